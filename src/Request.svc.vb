@@ -1436,7 +1436,7 @@ Public Class Request
         Return IntReturnVal
     End Function
 
-    Public Function loadLCNumber(ByVal accountid As Integer, ByVal orgelementID As Integer) As System.Data.DataSet
+    Public Function loadLCNumber(ByVal accountid As Integer, ByVal orgelementID As Integer) As System.Data.DataSet Implements IRequest.loadLCNumber
         Dim dsReq As New DataSet
         Dim adOptions As New AdDataAccessOptions
         Dim Ssqlquery As New Text.StringBuilder
@@ -1460,7 +1460,7 @@ Public Class Request
         Return dsReq
     End Function
 
-    Public Function load_lcapplicationid(ByVal uxLCNumberType As String, ByVal orgelementID As Integer) As System.Data.DataSet
+    Public Function load_lcapplicationid(ByVal uxLCNumberType As String, ByVal orgelementID As Integer) As System.Data.DataSet Implements IRequest.load_lcapplicationid
         Dim dsReq As New DataSet
         Dim adOptions As New AdDataAccessOptions
         Dim Ssqlquery As New Text.StringBuilder
@@ -1557,7 +1557,7 @@ Public Class Request
 
 #Region "Stop Payment"
 
-    Public Function SubmitStopPaymentDetails(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer) As Integer
+    Public Function SubmitStopPaymentDetails(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer) As Integer Implements IRequest.SubmitStopPaymentDetails
 
         Try
             Dim connString As String = AppGlobal.GetConnectionString(orgElementId)
@@ -1605,7 +1605,7 @@ Public Class Request
         End Try
     End Function
 
-    Public Function SaveStopPaymentRequest(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer) As Integer
+    Public Function SaveStopPaymentRequest(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer) As Integer Implements IRequest.SaveStopPaymentRequest
         Dim adOptionsFDDetail As New AdDataAccessOptions
         Dim adOptions As New AdDataAccessOptions
         Dim paramListFDDetail As New Dictionary(Of String, Object)
@@ -1665,7 +1665,7 @@ Public Class Request
 #End Region
 
 #Region "Saving Loan Request"
-    Public Function SaveLoanRequest(ByVal LoginId As Integer, ByVal orgElementId As Integer, ByVal LoanHeadId As Integer, ByVal LoanAmount As Integer, ByVal PeriodInMonths As Integer, ByVal ExpiryDate As DateTime, ByVal AccountID As Integer) As Integer
+    Public Function SaveLoanRequest(ByVal LoginId As Integer, ByVal orgElementId As Integer, ByVal LoanHeadId As Integer, ByVal LoanAmount As Integer, ByVal PeriodInMonths As Integer, ByVal ExpiryDate As DateTime, ByVal AccountID As Integer) As Integer Implements IRequest.SaveLoanRequest
 
         Dim result As DataSet
         Dim returnValue As Integer
@@ -1886,7 +1886,7 @@ Public Class Request
 #End Region
 
 #Region "Get All Request"
-    Public Function GetAllRequestByLoginId(ByVal loginId As Integer) As DataSet
+    Public Function GetAllRequestByLoginId(ByVal loginId As Integer) As DataSet Implements IRequest.GetAllRequestByLoginId
 
         Dim ds As DataSet
         Try
@@ -2041,7 +2041,7 @@ Public Class Request
 #Region "FD And RD Recknor"
 
     Public Function GetFDRecknor(ByVal interestCalcMethod As Integer?, ByVal amount As Decimal, ByVal depositDate As Date, ByVal period As Integer, ByVal periodUnit As Integer, ByVal interestRate As Decimal, _
-                                 ByVal extraInterestRate As Decimal, ByVal showAvailScheme As Boolean, ByVal repaymentFreq As Integer, ByVal compoundingFreq As Integer) As DataSet
+                                 ByVal extraInterestRate As Decimal, ByVal showAvailScheme As Boolean, ByVal repaymentFreq As Integer, ByVal compoundingFreq As Integer) As DataSet Implements IRequest.GetFDRecknor
 
         Dim ds As New DataSet
         Dim dt As New DataTable
@@ -2093,7 +2093,7 @@ Public Class Request
     End Function
 
     Public Function GetRDRecknor(ByVal amount As Decimal, ByVal depositDate As Date, ByVal period As Integer, ByVal periodUnit As Integer, ByVal interestRate As Decimal, _
-                                 ByVal extraInterestRate As Decimal, ByVal showAvailScheme As Boolean) As DataSet
+                                 ByVal extraInterestRate As Decimal, ByVal showAvailScheme As Boolean) As DataSet Implements IRequest.GetRDRecknor
 
         Dim ds As New DataSet
         Dim dt As New DataTable
@@ -2229,7 +2229,7 @@ Public Class Request
         Return sds
     End Function
 
-    Public Function GetAmortizationChart_Urban(ByVal method As Integer, ByVal ExpiryDate As Date, ByVal InterestCompoundingFrequency As Integer, ByVal InstallmentAppliedFrequency As Integer, ByVal amount As Decimal, ByVal disbrushmentDate As Date, ByVal firstInstallmentDate As Date, ByVal loanPeriod As Double, ByVal interestRate As Double) As System.Data.DataSet
+    Public Function GetAmortizationChart_Urban(ByVal method As Integer, ByVal ExpiryDate As Date, ByVal InterestCompoundingFrequency As Integer, ByVal InstallmentAppliedFrequency As Integer, ByVal amount As Decimal, ByVal disbrushmentDate As Date, ByVal firstInstallmentDate As Date, ByVal loanPeriod As Double, ByVal interestRate As Double) As System.Data.DataSet Implements IRequest.GetAmortizationChart_Urban
         Dim sds As New DataSet
 
         Dim adOptions As New AdDataAccessOptions
@@ -3122,7 +3122,7 @@ Public Class Request
 #Region "Saving Deposite"
 
 #Region "Get Deposite Type"
-    Public Function GetDepositeType() As DataSet
+    Public Function GetDepositeType() As DataSet Implements IRequest.GetDepositeType
         Dim ds As DataSet
         Dim adOptions As New AdDataAccessOptions
         Try
@@ -3141,7 +3141,7 @@ Public Class Request
 #End Region
 
 #Region "Get Currency Type"
-    Public Function GetCurrencyType() As DataSet
+    Public Function GetCurrencyType() As DataSet Implements IRequest.GetCurrencyType
         Dim ds As DataSet
         Dim adOptions As New AdDataAccessOptions
         Try
@@ -3160,7 +3160,7 @@ Public Class Request
 #End Region
 
 #Region "Get Statement Frequency"
-    Public Function GetAccStatementFrequency() As DataSet
+    Public Function GetAccStatementFrequency() As DataSet Implements IRequest.GetAccStatementFrequency
         Dim ds As DataSet
         Dim adOptions As New AdDataAccessOptions
         Try
@@ -3203,7 +3203,7 @@ Public Class Request
 
 
 #Region "Save Loan request"
-    Public Function SaveDepositeRequest(ByVal LoginId As Integer, ByVal orgElementId As Integer, ByVal DepositeTypeId As Integer, ByVal CurrencyTypeId As Integer, ByVal AccStatementFrequencyId As Integer, ByVal IsChequeBookRequired As Int16, ByVal Remarks As String, ByVal DepositAmount As Decimal, ByVal PeriodInMonths As Integer, ByVal LinkCheckingAccountid As Integer, ByVal ExpiryDate As DateTime, ByVal AccountID As Integer) As Integer
+    Public Function SaveDepositeRequest(ByVal LoginId As Integer, ByVal orgElementId As Integer, ByVal DepositeTypeId As Integer, ByVal CurrencyTypeId As Integer, ByVal AccStatementFrequencyId As Integer, ByVal IsChequeBookRequired As Int16, ByVal Remarks As String, ByVal DepositAmount As Decimal, ByVal PeriodInMonths As Integer, ByVal LinkCheckingAccountid As Integer, ByVal ExpiryDate As DateTime, ByVal AccountID As Integer) As Integer Implements IRequest.SaveDepositeRequest
         Dim adoptions As New AdDataAccessOptions
         Dim result As DataSet = CheckCustomerForDepositeAccApp(LoginId, DepositeTypeId, Nothing)    'Check if any saved request is there with Loan pending against same customer for same facility
         Dim returnValue As Integer
@@ -3248,7 +3248,7 @@ Public Class Request
 #End Region
 
 #Region "GetDepositeApplicationRequest"
-    Public Function GetDepositeApplicationRequest(ByVal ReqID As String) As DataSet
+    Public Function GetDepositeApplicationRequest(ByVal ReqID As String) As DataSet Implements IRequest.GetDepositeApplicationRequest
         Dim ds As DataSet
         Try
             Dim sb As New Text.StringBuilder

@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# Builds and runs all tests: installs what is missing, starts the database stand-in and the mail sink.
+set -euo pipefail
+top=$(cd "$(dirname "$0")" && pwd)
+run=$(mkdir -p "$top/.run" && cd "$top/.run" && pwd)
+need=""
+for p in mono-complete mariadb-server python3-aiosmtpd; do
+  dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
+done
+[ -z "$need" ] || { apt-get update && apt-get install -y $need; }
+bash "$top/stubs/db/start.sh"
+if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
+  nohup python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
+fi
+MONO_IOMAP=all dotnet test "$top/tests/MelleLio.WsHelpDesk.Tests.vbproj"
