@@ -20,7 +20,8 @@ if ! sql -e 'SELECT 1' >/dev/null 2>&1; then
 fi
 sql -e "CREATE DATABASE IF NOT EXISTS dbo; CREATE USER IF NOT EXISTS 'helpdesk'@'127.0.0.1' IDENTIFIED BY 'helpdesk';
         GRANT ALL ON dbo.* TO 'helpdesk'@'127.0.0.1';"
-for f in "$here"/schema.sql "$here"/procedures*.sql "$here"/data.sql; do
-  [ -f "$f" ] && sql dbo < "$f"
+# the shared tables first, then each service area's tables, procedures and rows, then the shared rows
+for f in "$here"/schema.sql $(ls "$here"/*.sql | grep -v -e '/schema.sql$' -e '/data.sql$') "$here"/data.sql; do
+  sql dbo < "$f"
 done
 echo "database: 127.0.0.1:3307 (dbo)"
