@@ -23,137 +23,59 @@ Public Class AppGlobal
     End Function
 
     Function GetSysMessages() As DataSet Implements IAppGlobal.GetSysMessages
-        Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
-        Try
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetSysMessages"
-            adda.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
-            End If
-            Return result
-        Catch ex As Exception
-            Throw New ApplicationException(ex.Message)
-        Finally
-            adda = Nothing
-            storedProcedureParamList = Nothing
-        End Try
+        Return ExecuteProcedure("pr_hd_GetSysMessages", New Dictionary(Of String, Object), "BankHoConnectionString")
     End Function
 
     Function GetAccountBasicDetails(accountId As Integer, orgElementId As Integer) As DataSet Implements IAppGlobal.GetAccountBasicDetails
-        Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
-        Try
-            storedProcedureParamList.Add("@p_accountId", accountId)
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetAccountBasicDetails"
-            adda.ConnectionInfo = New AdConnectionInfo(GetConnectionString(orgElementId))
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
-            End If
-            Return result
-        Catch ex As Exception
-            Throw New ApplicationException(ex.Message)
-        Finally
-            adda = Nothing
-            storedProcedureParamList = Nothing
-        End Try
+        Dim paramList As New Dictionary(Of String, Object)
+        paramList.Add("@p_accountId", accountId)
+        Return ExecuteProcedure("pr_hd_GetAccountBasicDetails", paramList, GetConnectionString(orgElementId))
     End Function
 
     Function GetMenus(menuid As Integer, AccountTypeCode As Integer) As DataSet Implements IAppGlobal.GetMenus
-        Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
-        Try
-            storedProcedureParamList.Add("@p_menuId", menuid)
-            storedProcedureParamList.Add("@p_accountTypeCode", AccountTypeCode)
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetMenus"
-            adda.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
-            End If
-            Return result
-        Catch ex As Exception
-            Throw New ApplicationException(ex.Message)
-        Finally
-            adda = Nothing
-            storedProcedureParamList = Nothing
-        End Try
+        Dim paramList As New Dictionary(Of String, Object)
+        paramList.Add("@p_menuId", menuid)
+        paramList.Add("@p_accountTypeCode", AccountTypeCode)
+        Return ExecuteProcedure("pr_hd_GetMenus", paramList, "BankHoConnectionString")
     End Function
 
     Function GetMenusByLoginUser(menuid As Integer, loginId As Integer) As DataSet Implements IAppGlobal.GetMenusByLoginUser
-        Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
-        Try
-            storedProcedureParamList.Add("@p_menuId", menuid)
-            storedProcedureParamList.Add("@p_loginId", loginId)
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetMenusByLoginUser"
-            adda.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
-            End If
-            Return result
-        Catch ex As Exception
-            Throw New ApplicationException(ex.Message)
-        Finally
-            adda = Nothing
-            storedProcedureParamList = Nothing
-        End Try
+        Dim paramList As New Dictionary(Of String, Object)
+        paramList.Add("@p_menuId", menuid)
+        paramList.Add("@p_loginId", loginId)
+        Return ExecuteProcedure("pr_hd_GetMenusByLoginUser", paramList, "BankHoConnectionString")
     End Function
 
     Function GetModuleName(loginId As Integer) As String Implements IAppGlobal.GetModuleName
-        Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
-        Try
-            storedProcedureParamList.Add("@p_loginId", loginId)
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetModuleName"
-            adda.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
-            End If
-            If result.Tables(0).Rows.Count = 0 Then
-                Return ""
-            End If
-            Return result.Tables(0).Rows(0)("ModuleName").ToString()
-        Catch ex As Exception
-            Throw New ApplicationException(ex.Message)
-        Finally
-            adda = Nothing
-            storedProcedureParamList = Nothing
-        End Try
+        Dim paramList As New Dictionary(Of String, Object)
+        paramList.Add("@p_loginId", loginId)
+        Dim result As DataSet = ExecuteProcedure("pr_hd_GetModuleName", paramList, "BankHoConnectionString")
+        If result.Tables(0).Rows.Count = 0 Then
+            Return ""
+        End If
+        Return result.Tables(0).Rows(0)("ModuleName").ToString()
     End Function
 
     Function GetClientEmailConfig() As DataSet Implements IAppGlobal.GetClientEmailConfig
+        Return ExecuteProcedure("pr_hd_GetClientEmailConfig", New Dictionary(Of String, Object), "BankHoConnectionString")
+    End Function
+
+    ''' <summary>Runs a procedure on the named connection; a message in @error becomes an ApplicationException.</summary>
+    Private Shared Function ExecuteProcedure(procedureName As String, paramList As Dictionary(Of String, Object), connectionName As String) As DataSet
         Dim adda As New AdDataAccessOptions
-        Dim storedProcedureParamList As New Dictionary(Of String, Object)
-        Dim result As New DataSet
         Try
-            adda.StoredProcedureParamList = storedProcedureParamList
-            adda.StoredProcedureName = "pr_hd_GetClientEmailConfig"
-            adda.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            result = AdDataAccessComponent.Execute(adda)
-            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
-                Throw New ApplicationException(storedProcedureParamList("@error").ToString())
+            adda.StoredProcedureParamList = paramList
+            adda.StoredProcedureName = procedureName
+            adda.ConnectionInfo = New AdConnectionInfo(connectionName)
+            Dim result As DataSet = AdDataAccessComponent.Execute(adda)
+            If Not String.IsNullOrEmpty(paramList("@error").ToString()) Then
+                Throw New ApplicationException(paramList("@error").ToString())
             End If
             Return result
         Catch ex As Exception
             Throw New ApplicationException(ex.Message)
         Finally
             adda = Nothing
-            storedProcedureParamList = Nothing
         End Try
     End Function
 
