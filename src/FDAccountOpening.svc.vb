@@ -218,7 +218,7 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
             If ds.Tables(0).Rows.Count = 0 Then
                 Throw New ApplicationException("No such account found.")
             Else
-                Return ds.Tables(0).Rows(0).Item("OrgElementId")
+                Return ds.Tables(0).Rows(0).Item("GlobalClientId")
             End If
         Catch ex As Exception
             Throw New ApplicationException(ex.Message)
