@@ -12,7 +12,7 @@ done
 dotnet build "$top/src/MelleLio.WsHelpDesk.vbproj" -nologo -v q
 bash "$top/stubs/db/start.sh"
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
-  nohup python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
+  nohup /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
 fi
 if ! (exec 3<>/dev/tcp/127.0.0.1/9000) 2>/dev/null; then
   MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9000 \

@@ -10,6 +10,6 @@ done
 [ -z "$need" ] || { apt-get update && apt-get install -y $need; }
 bash "$top/stubs/db/start.sh"
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
-  nohup python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
+  nohup /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
 fi
 MONO_IOMAP=all dotnet test "$top/tests/MelleLio.WsHelpDesk.Tests.vbproj"

@@ -414,6 +414,7 @@ Public Class Authentication
             If Not String.IsNullOrEmpty(paramList("@error").ToString()) Then
                 Throw New ApplicationException(paramList("@error").ToString)
             End If
+            Return True
         Catch ex As Exception
             Throw New ApplicationException(ex.Message)
         Finally
