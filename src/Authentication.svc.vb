@@ -505,7 +505,6 @@ Public Class Authentication
                             mm.Priority = MailPriority.High
                             mm.IsBodyHtml = True
                             Dim sc As New SmtpClient(dsTemp.Tables(0).Rows(0)("SmtpClient").ToString())
-                            sc.UseDefaultCredentials = True
                             sc.DeliveryMethod = SmtpDeliveryMethod.Network
                             SMTPPwd = dsTemp.Tables(0).Rows(0)("EmailId").ToString()
                             Dim SmtpHost As String = dsTemp.Tables(0).Rows(0)("SmtpClient").ToString()
@@ -1067,7 +1066,6 @@ Public Class Authentication
 
     Function SendEmail(ByVal UserAddress As String, ByVal UserPassword As String, ByVal emailTo As String, ByVal subject As String, ByVal body As String, ByVal smtpserver As String, ByVal smtpport As Integer, ByVal sslenable As Boolean) As String Implements IAuthentication.SendEmail
         Dim sc As New SmtpClient(smtpserver)
-        sc.UseDefaultCredentials = True
         sc.DeliveryMethod = SmtpDeliveryMethod.Network
         Dim SmtpHost As String = smtpserver
         sc.Credentials = New System.Net.NetworkCredential(UserAddress, UserPassword)
