@@ -13,6 +13,7 @@ dotnet build "$top/src/MelleLio.WsHelpDesk.vbproj" -nologo -v q
 bash "$top/stubs/db/start.sh"
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
   nohup /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
+  for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null && break; sleep 1; done
 fi
 if ! (exec 3<>/dev/tcp/127.0.0.1/9000) 2>/dev/null; then
   MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:9000 \

@@ -11,5 +11,6 @@ done
 bash "$top/stubs/db/start.sh"
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then
   nohup /usr/bin/python3 -u -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/mail.log" 2>&1 & echo $! >"$run/mail.pid"
+  for _ in $(seq 30); do (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null && break; sleep 1; done
 fi
 MONO_IOMAP=all dotnet test "$top/tests/MelleLio.WsHelpDesk.Tests.vbproj"
