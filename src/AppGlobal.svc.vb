@@ -9,13 +9,9 @@ Public Class AppGlobal
         If System.Configuration.ConfigurationManager.AppSettings("IsSingleDB") = "1" Then
             Return "BankHoConnectionString"
         End If
-        Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
         paramList.Add("@p_orgElementId", orgElementId)
-        options.StoredProcedureName = "pr_hd_GetConnectionStringName"
-        options.StoredProcedureParamList = paramList
-        options.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-        Dim ds As DataSet = AdDataAccessComponent.Execute(options)
+        Dim ds As DataSet = ExecuteProcedure("pr_hd_GetConnectionStringName", paramList, "BankHoConnectionString")
         If ds.Tables(0).Rows.Count = 0 Then
             Return ""
         End If
