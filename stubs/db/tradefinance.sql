@@ -1,0 +1,313 @@
+-- Stand-in for the SQL Server objects of trade finance: BG, SG and LC applications, amendments, history, inquiry.
+-- Status of an application: 'Saved' -> 'Submitted' (awaits the bank) -> 'Accepted' or 'Rejected'.
+
+CREATE TABLE IF NOT EXISTS BGType (
+  BGTypeId INT PRIMARY KEY,
+  BGTypeName VARCHAR(100)
+);
+
+CREATE TABLE IF NOT EXISTS BGApplication (
+  BGApplicationId INT AUTO_INCREMENT PRIMARY KEY,
+  AccountId INT,
+  ApplicantName VARCHAR(200),
+  ApplicantAddress VARCHAR(500),
+  BGNo VARCHAR(50),
+  Purpose VARCHAR(500),
+  Beneficiary VARCHAR(200),
+  Currency VARCHAR(20),
+  LimitSanctioned DECIMAL(18,2),
+  GuranteeAmount DECIMAL(18,2),
+  SanctionDate DATETIME,
+  ExpiryDate DATETIME,
+  GuaranteeFromDate DATETIME,
+  GuaranteeToDate DATETIME,
+  ClaimFromDate DATETIME,
+  ClaimToDate DATETIME,
+  BGType INT NULL,
+  AuthorizedBy INT,
+  EnteredBy INT,
+  Status VARCHAR(20) DEFAULT 'Saved',
+  SubmittedOn DATETIME NULL
+);
+
+CREATE TABLE IF NOT EXISTS SGApplication (
+  SGApplicationId INT AUTO_INCREMENT PRIMARY KEY,
+  AccountId INT,
+  SGStatus VARCHAR(5),
+  ApplicantName VARCHAR(200),
+  ApplicantAddress VARCHAR(500),
+  ApplicantAccountNo VARCHAR(50),
+  CustomerRefNo VARCHAR(50),
+  ApplicantContactNo VARCHAR(50),
+  ShipperName VARCHAR(200),
+  ConsigneeName VARCHAR(200),
+  ConsigneeAddress VARCHAR(500),
+  BillOfLadingNo VARCHAR(50),
+  VesselName VARCHAR(100),
+  VoyageFlightNo VARCHAR(50),
+  ShippingCompanyName VARCHAR(200),
+  GoodsDescription VARCHAR(500),
+  GoodsCurrency VARCHAR(20),
+  PlaceOfLoading VARCHAR(100),
+  PlaceOfDischarge VARCHAR(100),
+  ShippingDocumentNo VARCHAR(50),
+  ShipmentDate DATETIME,
+  GoodsQty INT,
+  GoodsAmount DECIMAL(18,2),
+  IsCollectionBillNo TINYINT(1) DEFAULT 0,
+  IsLetterOfCredit TINYINT(1) DEFAULT 0,
+  IsOtherRefNo TINYINT(1) DEFAULT 0,
+  AuthorizedBy INT,
+  EnteredBy INT,
+  Status VARCHAR(20) DEFAULT 'Saved',
+  SubmittedOn DATETIME NULL
+);
+
+ALTER TABLE LCApplication
+  ADD COLUMN IF NOT EXISTS IsImport TINYINT(1) DEFAULT 1,
+  ADD COLUMN IF NOT EXISTS ReferenceNo VARCHAR(50),
+  ADD COLUMN IF NOT EXISTS BeneficiaryName VARCHAR(200),
+  ADD COLUMN IF NOT EXISTS CurrencyCode VARCHAR(3),
+  ADD COLUMN IF NOT EXISTS LastShipmentDate DATETIME,
+  ADD COLUMN IF NOT EXISTS ShipmentFrom VARCHAR(100),
+  ADD COLUMN IF NOT EXISTS ShipmentTo VARCHAR(100),
+  ADD COLUMN IF NOT EXISTS PlaceOfLoading VARCHAR(100),
+  ADD COLUMN IF NOT EXISTS PlaceOfDischarge VARCHAR(100),
+  ADD COLUMN IF NOT EXISTS GoodsDescription VARCHAR(500),
+  ADD COLUMN IF NOT EXISTS IsPartShipments TINYINT(1) DEFAULT 0,
+  ADD COLUMN IF NOT EXISTS IsTransshipment TINYINT(1) DEFAULT 0,
+  ADD COLUMN IF NOT EXISTS Status VARCHAR(20) DEFAULT 'Saved',
+  ADD COLUMN IF NOT EXISTS SubmittedOn DATETIME NULL;
+
+CREATE TABLE IF NOT EXISTS LCHistory (
+  LCHistoryId INT AUTO_INCREMENT PRIMARY KEY,
+  ProductCode CHAR(2),
+  ApplicationId INT,
+  HistoryDate DATETIME,
+  UserId INT,
+  Action VARCHAR(30),
+  IsAccepted TINYINT(1) NULL,
+  Remarks VARCHAR(500)
+);
+
+CREATE TABLE IF NOT EXISTS LCAmendment (
+  LCAmendmentId INT AUTO_INCREMENT PRIMARY KEY,
+  LCApplicationId INT,
+  NewLCExpiryDate DATETIME,
+  LCAmendmentDate DATETIME,
+  LastShipmentDate DATETIME,
+  OriginalLCAmount DECIMAL(18,2),
+  IncreaseLCAmount DECIMAL(18,2),
+  DecreaseLCAmount DECIMAL(18,2),
+  NewLCAmount DECIMAL(18,2),
+  NewAdditionalAmount DECIMAL(18,2),
+  ShipmentFrom VARCHAR(100),
+  ShipmentTo VARCHAR(100),
+  NewShipmentPeriod VARCHAR(100),
+  NewPlaceOfLoading VARCHAR(100),
+  NewPlaceOfDischarge VARCHAR(100),
+  Description VARCHAR(500),
+  PrincipleAccountNo VARCHAR(50),
+  FeeAccountNo VARCHAR(50),
+  GoodsDescription VARCHAR(500),
+  IsPartShipments TINYINT(1),
+  IsTransshipment TINYINT(1),
+  AuthorizedBy INT,
+  EnteredBy INT,
+  IsPassed TINYINT(1) DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS SGAmendment (
+  SGAmendmentId INT AUTO_INCREMENT PRIMARY KEY,
+  SGApplicationId INT,
+  OriginalSGAmount DECIMAL(18,2),
+  NewSGQty INT,
+  NewSGAmount DECIMAL(18,2),
+  NewGoodsDescription VARCHAR(500),
+  AuthorizedBy INT,
+  EnteredBy INT,
+  CreatedBy INT
+);
+
+CREATE TABLE IF NOT EXISTS BGAmendment (
+  BGAmendmentId INT AUTO_INCREMENT PRIMARY KEY,
+  BGApplicationId INT,
+  NewApplicantName VARCHAR(200),
+  NewApplicantAddress VARCHAR(500),
+  NewBeneficiary VARCHAR(200),
+  OriginalBGAmount DECIMAL(18,2),
+  IncreaseBGAmount DECIMAL(18,2),
+  DecreaseBGAmount DECIMAL(18,2),
+  NewBGAmount DECIMAL(18,2),
+  AmendmentCharges DOUBLE,
+  NewBGExpiryDate DATETIME,
+  AuthorizedBy INT,
+  EnteredBy INT,
+  IsPassed TINYINT(1) DEFAULT 0
+);
+
+CREATE TABLE IF NOT EXISTS hd_RequestLCAmendment (
+  RequestLCAmendmentId INT AUTO_INCREMENT PRIMARY KEY,
+  RequestId INT,
+  LCApplicationID INT,
+  lcapplicationno VARCHAR(50),
+  Amendmentdate DATETIME,
+  CreatedBy INT,
+  CreatedOn DATETIME
+);
+
+-- The LC, SG and BG applications side by side (an LC's account comes from LCAccountInfo).
+CREATE OR REPLACE VIEW TFApplication AS
+  SELECT 'LC' AS ProductCode, l.LCApplicationId AS ApplicationId, l.LCApplicationNo AS ApplicationNo, i.accountid AS AccountId,
+    l.amount AS Amount, l.CurrencyCode, l.lcexpirydate AS ExpiryDate, l.Status, l.SubmittedOn
+  FROM LCApplication l LEFT JOIN LCAccountInfo i ON i.LCApplicationId = l.LCApplicationId
+  UNION ALL
+  SELECT 'SG', SGApplicationId, BillOfLadingNo, AccountId, GoodsAmount, GoodsCurrency, NULL, Status, SubmittedOn FROM SGApplication
+  UNION ALL
+  SELECT 'BG', BGApplicationId, BGNo, AccountId, GuranteeAmount, Currency, ExpiryDate, Status, SubmittedOn FROM BGApplication;
+
+DELIMITER $$
+
+-- R11 bank guarantee ---------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE pr_hd_BGType(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT BGTypeId, BGTypeName FROM BGType ORDER BY BGTypeId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveBGApplication(
+  IN BGApplicationId INT, IN AccountId INT, IN ApplicantName VARCHAR(200), IN ApplicantAddress VARCHAR(500),
+  IN LimitSanctioned DECIMAL(18,2), IN SanctionDate DATETIME, IN ExpiryDate DATETIME, IN BGNo VARCHAR(50),
+  IN BGType INT, IN GuranteeAmount DECIMAL(18,2), IN Purpose VARCHAR(500), IN Beneficiary VARCHAR(200),
+  IN Currency VARCHAR(20), IN GuaranteeFromDate DATETIME, IN GuaranteeToDate DATETIME, IN ClaimFromDate DATETIME,
+  IN ClaimToDate DATETIME, IN AuthorizedBy INT, IN EnteredBy INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  IF BGApplicationId IS NULL THEN
+    INSERT INTO BGApplication (AccountId, ApplicantName, ApplicantAddress, LimitSanctioned, SanctionDate, ExpiryDate,
+      BGNo, BGType, GuranteeAmount, Purpose, Beneficiary, Currency, GuaranteeFromDate, GuaranteeToDate, ClaimFromDate,
+      ClaimToDate, AuthorizedBy, EnteredBy, Status)
+    VALUES (AccountId, ApplicantName, ApplicantAddress, LimitSanctioned, SanctionDate, ExpiryDate, BGNo, BGType,
+      GuranteeAmount, Purpose, Beneficiary, Currency, GuaranteeFromDate, GuaranteeToDate, ClaimFromDate, ClaimToDate,
+      AuthorizedBy, EnteredBy, 'Saved');
+  ELSE
+    UPDATE BGApplication b SET b.AccountId = AccountId, b.ApplicantName = ApplicantName,
+      b.ApplicantAddress = ApplicantAddress, b.LimitSanctioned = LimitSanctioned, b.SanctionDate = SanctionDate,
+      b.ExpiryDate = ExpiryDate, b.BGNo = BGNo, b.BGType = BGType, b.GuranteeAmount = GuranteeAmount,
+      b.Purpose = Purpose, b.Beneficiary = Beneficiary, b.Currency = Currency, b.GuaranteeFromDate = GuaranteeFromDate,
+      b.GuaranteeToDate = GuaranteeToDate, b.ClaimFromDate = ClaimFromDate, b.ClaimToDate = ClaimToDate,
+      b.AuthorizedBy = AuthorizedBy, b.EnteredBy = EnteredBy
+    WHERE b.BGApplicationId = BGApplicationId;
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_SB_HD_GetBGApplication(IN p_AccountId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT BGApplicationId, BGNo, ApplicantName, Beneficiary, GuranteeAmount, Currency, SanctionDate, ExpiryDate, Status
+  FROM BGApplication WHERE AccountId = p_AccountId ORDER BY BGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_GetBgApplicationByID(IN p_BGApplicationId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM BGApplication WHERE BGApplicationId = p_BGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_BGApplication_Delete(IN p_BGApplicationId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  DELETE FROM BGApplication WHERE BGApplicationId = p_BGApplicationId AND Status = 'Saved';
+  IF ROW_COUNT() = 0 THEN SET error = 'Only a saved, unsubmitted application can be deleted'; END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_Load_BGDetails(IN BGId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM BGApplication WHERE BGApplicationId = BGId;
+END$$
+
+-- Submission and the bank's answer, for LC, SG and BG alike (productCode).
+CREATE OR REPLACE PROCEDURE pr_hd_saveLCSubmission(IN LCApplicationId VARCHAR(20), IN LCHistoryDate DATETIME,
+  IN productCode VARCHAR(2), IN UserId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  IF NOT EXISTS (SELECT 1 FROM TFApplication t WHERE t.ProductCode = productCode AND t.ApplicationId = LCApplicationId) THEN
+    SET error = 'No such application';
+  ELSE
+    IF productCode = 'LC' THEN
+      UPDATE LCApplication l SET l.Status = 'Submitted', l.SubmittedOn = LCHistoryDate WHERE l.LCApplicationId = LCApplicationId;
+    ELSEIF productCode = 'SG' THEN
+      UPDATE SGApplication SET Status = 'Submitted', SubmittedOn = LCHistoryDate WHERE SGApplicationId = LCApplicationId;
+    ELSE
+      UPDATE BGApplication SET Status = 'Submitted', SubmittedOn = LCHistoryDate WHERE BGApplicationId = LCApplicationId;
+    END IF;
+    INSERT INTO LCHistory (ProductCode, ApplicationId, HistoryDate, UserId, Action)
+    VALUES (productCode, LCApplicationId, LCHistoryDate, UserId, 'Submitted');
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveLCBankMessage(IN productCode VARCHAR(2), IN LCApplicationId INT, IN IsAccepted TINYINT(1),
+  IN Remarks VARCHAR(500), IN LCHistoryDate DATETIME, IN UserId INT, OUT error VARCHAR(500))
+BEGIN
+  DECLARE answer VARCHAR(20) DEFAULT IF(IsAccepted, 'Accepted', 'Rejected');
+  SET error = '';
+  IF NOT EXISTS (SELECT 1 FROM TFApplication t WHERE t.ProductCode = productCode AND t.ApplicationId = LCApplicationId) THEN
+    SET error = 'No such application';
+  ELSE
+    IF productCode = 'LC' THEN
+      UPDATE LCApplication l SET l.Status = answer WHERE l.LCApplicationId = LCApplicationId;
+    ELSEIF productCode = 'SG' THEN
+      UPDATE SGApplication SET Status = answer WHERE SGApplicationId = LCApplicationId;
+    ELSE
+      UPDATE BGApplication SET Status = answer WHERE BGApplicationId = LCApplicationId;
+    END IF;
+    INSERT INTO LCHistory (ProductCode, ApplicationId, HistoryDate, UserId, Action, IsAccepted, Remarks)
+    VALUES (productCode, LCApplicationId, LCHistoryDate, UserId, answer, IsAccepted, Remarks);
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetBgGridCount(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT BGApplicationId, BGNo, ApplicantName, GuranteeAmount, Currency, SubmittedOn, COUNT(*) OVER () AS GridCount
+  FROM BGApplication WHERE Status = 'Submitted' ORDER BY SubmittedOn;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetBgMessage_GridCount(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT b.BGApplicationId, b.BGNo, b.ApplicantName, b.GuranteeAmount, b.Currency, b.Status, h.IsAccepted, h.Remarks,
+    h.HistoryDate AS MessageDate, COUNT(*) OVER () AS GridCount
+  FROM BGApplication b JOIN LCHistory h ON h.LCHistoryId = (SELECT MAX(LCHistoryId) FROM LCHistory
+    WHERE ProductCode = 'BG' AND ApplicationId = b.BGApplicationId AND IsAccepted IS NOT NULL)
+  WHERE b.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
+END$$
+
+-- R18 history of an application (all three products keep it in LCHistory).
+CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT LCHistoryId, HistoryDate, Action, IsAccepted, Remarks, UserId FROM LCHistory
+  WHERE ProductCode = 'LC' AND ApplicationId = lcApplicationId ORDER BY LCHistoryId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetSGHistoryDetails(IN SGApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT LCHistoryId, HistoryDate, Action, IsAccepted, Remarks, UserId FROM LCHistory
+  WHERE ProductCode = 'SG' AND ApplicationId = SGApplicationId ORDER BY LCHistoryId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetBGHistoryDetails(IN BGApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT LCHistoryId, HistoryDate, Action, IsAccepted, Remarks, UserId FROM LCHistory
+  WHERE ProductCode = 'BG' AND ApplicationId = BGApplicationId ORDER BY LCHistoryId;
+END$$
+
+DELIMITER ;
+
+INSERT IGNORE INTO BGType (BGTypeId, BGTypeName) VALUES
+  (1, 'Performance Guarantee'), (2, 'Financial Guarantee'), (3, 'Bid Bond'), (4, 'Advance Payment Guarantee');
