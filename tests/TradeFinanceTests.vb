@@ -17,6 +17,23 @@ Public Class TradeFinanceTests
         Return CInt(svc.SearchBGApplication(accountId, Org).Tables(0).Select("BGNo = '" & bgNo & "'")(0)("BGApplicationId"))
     End Function
 
+    Private Function SaveSG(accountId As Integer, billNo As String, shipper As String, voyage As String, company As String, currency As String,
+                            shipped As Date, amount As Decimal, Optional id As Integer = 0) As Integer
+        Return svc.SaveSGApplication(accountId, id, "False", "True", "False", "TF Imports", "2 Dock Rd", "TF-ACC-1", "TFREF", "555-0100",
+                                     shipper, "TF Imports", "2 Dock Rd", billNo, "MV Tern", voyage, shipped, company, "Steel coils", 40, amount,
+                                     currency, "Rotterdam", "Mumbai", "", "TFLC-DOC", "", 5001, Org)
+    End Function
+
+    Private Function SGId(accountId As Integer, billNo As String) As Integer
+        Return CInt(svc.SearchSGApplication(accountId, Org).Tables(0).Select("BillOfLadingNo = '" & billNo & "'")(0)("SGApplicationId"))
+    End Function
+
+    Private Shared Sub ClearSG(accountId As Integer)
+        Db.Exec("DELETE h FROM LCHistory h JOIN SGApplication s ON h.ProductCode = 'SG' AND h.ApplicationId = s.SGApplicationId WHERE s.AccountId = @p0", accountId)
+        Db.Exec("DELETE a FROM SGAmendment a JOIN SGApplication s ON a.SGApplicationId = s.SGApplicationId WHERE s.AccountId = @p0", accountId)
+        Db.Exec("DELETE FROM SGApplication WHERE AccountId = @p0", accountId)
+    End Sub
+
     <Fact>
     Public Sub R11_BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
         Db.Exec("DELETE h FROM LCHistory h JOIN BGApplication b ON h.ProductCode = 'BG' AND h.ApplicationId = b.BGApplicationId WHERE b.AccountId = 5011")
@@ -49,6 +66,35 @@ Public Class TradeFinanceTests
         svc.DeleteBGApplication(id, Org)
         svc.DeleteBGApplication(other, Org)
         Assert.Equal({id}, Ids(svc.SearchBGApplication(5011, Org).Tables(0), "BGApplicationId"))
+    End Sub
+
+    <Fact>
+    Public Sub R12_SG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
+        ClearSG(5012)
+        SaveSG(5012, "TFBL12A", "Hansa Lines", "V12", "Hansa Shipping", "USD", #2026-03-01#, 40000D)
+        SaveSG(5012, "TFBL12B", "Hansa Lines", "V12", "Hansa Shipping", "USD", #2026-03-01#, 100D)
+        Dim id = SGId(5012, "TFBL12A")
+        Assert.Equal(id, SaveSG(5012, "TFBL12A", "Hansa Lines", "V12", "Hansa Shipping", "USD", #2026-03-01#, 42000D, id))
+        Dim row = svc.LoadSGApplication(id, Org).Tables(0).Rows(0)
+        Assert.Equal(42000D, CDec(row("GoodsAmount")))
+        Assert.True(CBool(row("IsLetterOfCredit")))
+        Assert.Equal("TFLC-DOC", row("ShippingDocumentNo"))
+        Assert.Equal(2, svc.SearchSGApplication(5012, Org).Tables(0).Rows.Count)
+
+        Assert.Equal(1, svc.SubmitSG(CStr(id), 5001, "", Org))
+        Assert.Equal(0, svc.SubmitSG(CStr(id), 5001, CStr(id), Org))
+        Assert.Contains(id, Ids(svc.Get_SgGridCount(Org).Tables(0), "SGApplicationId"))
+        Assert.Equal("Submitted", svc.Load_SGDetails(CStr(id), Org).Tables(0).Rows(0)("Status"))
+
+        Assert.Equal(0, svc.SaveSGBankMessage(id, True, "Cleared", 5002, CStr(id), Org))
+        Assert.DoesNotContain(id, Ids(svc.Get_SgGridCount(Org).Tables(0), "SGApplicationId"))
+        Dim message = svc.GetSgMessage_GridCount(Org).Tables(0).Select("SGApplicationId = " & id)(0)
+        Assert.Equal("Cleared", message("Remarks"))
+        Assert.True(CBool(message("IsAccepted")))
+
+        svc.DeleteSGApplication(id, Org)
+        svc.DeleteSGApplication(SGId(5012, "TFBL12B"), Org)
+        Assert.Equal({id}, Ids(svc.SearchSGApplication(5012, Org).Tables(0), "SGApplicationId"))
     End Sub
 
 End Class

@@ -285,6 +285,88 @@ BEGIN
   WHERE b.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
 END$$
 
+-- R12 shipping guarantee ------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveSGApplication(
+  IN SGApplicationId INT, IN p_SGStatus VARCHAR(5), IN AccountId INT, IN ApplicantName VARCHAR(200),
+  IN ApplicantAddress VARCHAR(500), IN ApplicantAccountNo VARCHAR(50), IN CustomerRefNo VARCHAR(50),
+  IN ApplicantContactNo VARCHAR(50), IN ShipperName VARCHAR(200), IN ConsigneeName VARCHAR(200),
+  IN ConsigneeAddress VARCHAR(500), IN BillOfLadingNo VARCHAR(50), IN VesselName VARCHAR(100),
+  IN VoyageFlightNo VARCHAR(50), IN ShipmentDate DATETIME, IN ShippingCompanyName VARCHAR(200),
+  IN GoodsDescription VARCHAR(500), IN GoodsQty INT, IN GoodsAmount DECIMAL(18,2), IN GoodsCurrency VARCHAR(20),
+  IN PlaceOfLoading VARCHAR(100), IN PlaceOfDischarge VARCHAR(100), IN IsCollectionBillNo TINYINT(1),
+  IN IsLetterOfCredit TINYINT(1), IN IsOtherRefNo TINYINT(1), IN ShippingDocumentNo VARCHAR(50),
+  IN AuthorizedBy INT, IN EnteredBy INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  IF SGApplicationId IS NULL THEN
+    INSERT INTO SGApplication (SGStatus, AccountId, ApplicantName, ApplicantAddress, ApplicantAccountNo, CustomerRefNo,
+      ApplicantContactNo, ShipperName, ConsigneeName, ConsigneeAddress, BillOfLadingNo, VesselName, VoyageFlightNo,
+      ShipmentDate, ShippingCompanyName, GoodsDescription, GoodsQty, GoodsAmount, GoodsCurrency, PlaceOfLoading,
+      PlaceOfDischarge, IsCollectionBillNo, IsLetterOfCredit, IsOtherRefNo, ShippingDocumentNo, AuthorizedBy, EnteredBy, Status)
+    VALUES (p_SGStatus, AccountId, ApplicantName, ApplicantAddress, ApplicantAccountNo, CustomerRefNo, ApplicantContactNo,
+      ShipperName, ConsigneeName, ConsigneeAddress, BillOfLadingNo, VesselName, VoyageFlightNo, ShipmentDate,
+      ShippingCompanyName, GoodsDescription, GoodsQty, GoodsAmount, GoodsCurrency, PlaceOfLoading, PlaceOfDischarge,
+      IFNULL(IsCollectionBillNo, 0), IFNULL(IsLetterOfCredit, 0), IFNULL(IsOtherRefNo, 0), ShippingDocumentNo,
+      AuthorizedBy, EnteredBy, 'Saved');
+  ELSE
+    UPDATE SGApplication s SET s.SGStatus = p_SGStatus, s.AccountId = AccountId, s.ApplicantName = ApplicantName,
+      s.ApplicantAddress = ApplicantAddress, s.ApplicantAccountNo = ApplicantAccountNo, s.CustomerRefNo = CustomerRefNo,
+      s.ApplicantContactNo = ApplicantContactNo, s.ShipperName = ShipperName, s.ConsigneeName = ConsigneeName,
+      s.ConsigneeAddress = ConsigneeAddress, s.BillOfLadingNo = BillOfLadingNo, s.VesselName = VesselName,
+      s.VoyageFlightNo = VoyageFlightNo, s.ShipmentDate = ShipmentDate, s.ShippingCompanyName = ShippingCompanyName,
+      s.GoodsDescription = GoodsDescription, s.GoodsQty = GoodsQty, s.GoodsAmount = GoodsAmount,
+      s.GoodsCurrency = GoodsCurrency, s.PlaceOfLoading = PlaceOfLoading, s.PlaceOfDischarge = PlaceOfDischarge,
+      s.IsCollectionBillNo = IFNULL(IsCollectionBillNo, 0), s.IsLetterOfCredit = IFNULL(IsLetterOfCredit, 0),
+      s.IsOtherRefNo = IFNULL(IsOtherRefNo, 0), s.ShippingDocumentNo = ShippingDocumentNo,
+      s.AuthorizedBy = AuthorizedBy, s.EnteredBy = EnteredBy
+    WHERE s.SGApplicationId = SGApplicationId;
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_SB_HD_GetSGApplication(IN p_AccountId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT SGApplicationId, ApplicantName, ShipperName, BillOfLadingNo, GoodsAmount, GoodsCurrency, ShipmentDate, SGStatus, Status
+  FROM SGApplication WHERE AccountId = p_AccountId ORDER BY SGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_GetSGApplicationDetails(IN p_SGApplicationId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM SGApplication WHERE SGApplicationId = p_SGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_SGApplication_Delete(IN p_SGApplicationId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  DELETE FROM SGApplication WHERE SGApplicationId = p_SGApplicationId AND Status = 'Saved';
+  IF ROW_COUNT() = 0 THEN SET error = 'Only a saved, unsubmitted application can be deleted'; END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_Load_SGDetails(IN SGId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM SGApplication WHERE SGApplicationId = SGId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_Get_SgGridCount(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT SGApplicationId, ApplicantName, GoodsAmount, GoodsCurrency, SubmittedOn, COUNT(*) OVER () AS GridCount
+  FROM SGApplication WHERE Status = 'Submitted' ORDER BY SubmittedOn;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetSgMessage_GridCount(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT s.SGApplicationId, s.ApplicantName, s.GoodsAmount, s.GoodsCurrency, s.Status, h.IsAccepted, h.Remarks,
+    h.HistoryDate AS MessageDate, COUNT(*) OVER () AS GridCount
+  FROM SGApplication s JOIN LCHistory h ON h.LCHistoryId = (SELECT MAX(LCHistoryId) FROM LCHistory
+    WHERE ProductCode = 'SG' AND ApplicationId = s.SGApplicationId AND IsAccepted IS NOT NULL)
+  WHERE s.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
