@@ -34,6 +34,23 @@ Public Class TradeFinanceTests
         Db.Exec("DELETE FROM SGApplication WHERE AccountId = @p0", accountId)
     End Sub
 
+    Private Shared Sub ClearLC(fromId As Integer, toId As Integer)
+        Db.Exec("DELETE FROM LCHistory WHERE ProductCode = 'LC' AND ApplicationId BETWEEN @p0 AND @p1", fromId, toId)
+        Db.Exec("DELETE FROM LCAmendment WHERE LCApplicationId BETWEEN @p0 AND @p1", fromId, toId)
+        Db.Exec("DELETE FROM LCAccountInfo WHERE LCApplicationId BETWEEN @p0 AND @p1", fromId, toId)
+        Db.Exec("DELETE FROM LCApplication WHERE LCApplicationId BETWEEN @p0 AND @p1", fromId, toId)
+    End Sub
+
+    Private Shared Sub AddLC(id As Integer, accountId As Integer, amount As Decimal, currency As String, expiry As Date, status As String,
+                             Optional beneficiary As String = "Orient Mills", Optional referenceNo As String = "TFREF",
+                             Optional isImport As Boolean = True, Optional lastShipment As Date = #2026-06-30#)
+        Db.Exec("INSERT INTO LCApplication (LCApplicationId, LCApplicationNo, amount, lcexpirydate, CurrencyCode, Status, BeneficiaryName, " &
+                "ReferenceNo, IsImport, LastShipmentDate, ShipmentFrom, ShipmentTo, PlaceOfLoading, PlaceOfDischarge, GoodsDescription) " &
+                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, 'Shanghai', 'Chennai', 'Shanghai', 'Chennai', 'Cotton yarn')",
+                id, "TF" & id, amount, expiry, currency, status, beneficiary, referenceNo, isImport, lastShipment)
+        Db.Exec("INSERT INTO LCAccountInfo (LCApplicationId, accountid) VALUES (@p0, @p1)", id, accountId)
+    End Sub
+
     <Fact>
     Public Sub R11_BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
         Db.Exec("DELETE h FROM LCHistory h JOIN BGApplication b ON h.ProductCode = 'BG' AND h.ApplicationId = b.BGApplicationId WHERE b.AccountId = 5011")
@@ -95,6 +112,33 @@ Public Class TradeFinanceTests
         svc.DeleteSGApplication(id, Org)
         svc.DeleteSGApplication(SGId(5012, "TFBL12B"), Org)
         Assert.Equal({id}, Ids(svc.SearchSGApplication(5012, Org).Tables(0), "SGApplicationId"))
+    End Sub
+
+    <Fact>
+    Public Sub R13_LC_is_submitted_answered_and_summed_into_the_outstanding_amount()
+        ClearLC(5130, 5139)
+        Db.Exec("DELETE FROM BGApplication WHERE AccountId = 5013")
+        AddLC(5131, 5013, 10000D, "USD", #2099-12-31#, "Saved")
+        AddLC(5132, 5013, 5000D, "USD", #2099-12-31#, "Accepted")
+        AddLC(5133, 5013, 9000D, "USD", #2020-12-31#, "Accepted")
+        AddLC(5134, 5013, 2000D, "EUR", #2099-12-31#, "Accepted")
+        Db.Exec("INSERT INTO LCAmendment (LCApplicationId, NewLCAmount, IsPassed) VALUES (5132, 7000, 1), (5132, 9900, 0)")
+        Db.Exec("INSERT INTO BGApplication (AccountId, BGNo, GuranteeAmount, Currency, ExpiryDate, Status) VALUES (5013, 'TFBG13', 800, 'USD', '2099-01-01', 'Accepted')")
+
+        Assert.Equal("TF5131", svc.Load_LcDetails("5131", Org).Tables(0).Rows(0)("LCApplicationNo"))
+        Assert.Equal(1, svc.SubmitLc("5131", 5001, "", Org))
+        Assert.Equal(0, svc.SubmitLc("5131", 5001, "5131", Org))
+        Assert.Contains(5131, Ids(svc.Get_LcGridCount(Org).Tables(0), "LCApplicationId"))
+        Assert.Equal("Submitted", svc.Load_OngoingTasks(Org).Tables(0).Select("ProductCode = 'LC' AND ApplicationId = 5131")(0)("Status"))
+
+        Assert.Equal(0, svc.saveLCBankMessage(5131, True, "Confirmed", 5002, "5131", Org))
+        Assert.DoesNotContain(5131, Ids(svc.Get_LcGridCount(Org).Tables(0), "LCApplicationId"))
+        Assert.Empty(svc.Load_OngoingTasks(Org).Tables(0).Select("ProductCode = 'LC' AND ApplicationId = 5131"))
+
+        ' Accepted and unexpired only, each LC at its latest passed amendment: 10000 + 7000 USD, 2000 EUR; the BG apart.
+        Dim outstanding = svc.Load_OutstandingAmount(5013, Org).Tables(0).Rows.Cast(Of DataRow)().
+            Select(Function(r) r("ProductCode") & " " & r("CurrencyCode") & " " & CDec(r("OutstandingAmount")).ToString("0.00"))
+        Assert.Equal({"BG USD 800.00", "LC EUR 2000.00", "LC USD 17000.00"}, outstanding)
     End Sub
 
 End Class

@@ -367,6 +367,46 @@ BEGIN
   WHERE s.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
 END$$
 
+-- R13 letter of credit -------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE pr_hd_Load_LcDetails(IN LCId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT l.*, i.accountid AS AccountId FROM LCApplication l LEFT JOIN LCAccountInfo i ON i.LCApplicationId = l.LCApplicationId
+  WHERE l.LCApplicationId = LCId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_Get_LcGridCount(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT l.LCApplicationId, l.LCApplicationNo, i.accountid AS AccountId, l.BeneficiaryName, l.amount AS Amount,
+    l.CurrencyCode, l.SubmittedOn, COUNT(*) OVER () AS GridCount
+  FROM LCApplication l LEFT JOIN LCAccountInfo i ON i.LCApplicationId = l.LCApplicationId
+  WHERE l.Status = 'Submitted' ORDER BY l.SubmittedOn;
+END$$
+
+-- Ongoing tasks: the applications the bank has not answered yet.
+CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLcList(OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT ProductCode, ApplicationId, ApplicationNo, AccountId, Amount, CurrencyCode, ExpiryDate, Status, SubmittedOn
+  FROM TFApplication WHERE Status IN ('Saved', 'Submitted') ORDER BY ProductCode, ApplicationId;
+END$$
+
+-- What is outstanding: the accepted, unexpired applications of the account, at the amount of their latest passed amendment.
+CREATE OR REPLACE PROCEDURE pr_hd_lc_GetOutstandingAmount(IN AccountId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT t.ProductCode, t.CurrencyCode, SUM(COALESCE(CASE t.ProductCode
+      WHEN 'LC' THEN (SELECT a.NewLCAmount FROM LCAmendment a WHERE a.LCApplicationId = t.ApplicationId AND a.IsPassed = 1
+                      AND a.NewLCAmount IS NOT NULL ORDER BY a.LCAmendmentId DESC LIMIT 1)
+      WHEN 'BG' THEN (SELECT a.NewBGAmount FROM BGAmendment a WHERE a.BGApplicationId = t.ApplicationId AND a.IsPassed = 1
+                      AND a.NewBGAmount IS NOT NULL ORDER BY a.BGAmendmentId DESC LIMIT 1) END, t.Amount)) AS OutstandingAmount
+  FROM TFApplication t
+  WHERE t.AccountId = AccountId AND t.Status = 'Accepted' AND (t.ExpiryDate IS NULL OR t.ExpiryDate >= CURDATE())
+  GROUP BY t.ProductCode, t.CurrencyCode ORDER BY t.ProductCode, t.CurrencyCode;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
