@@ -51,6 +51,11 @@ Public Class TradeFinanceTests
         Db.Exec("INSERT INTO LCAccountInfo (LCApplicationId, accountid) VALUES (@p0, @p1)", id, accountId)
     End Sub
 
+    Private Function SaveLCAmendment(amendmentId As Integer, lcId As Integer, newAmount As String) As Integer
+        Return svc.SaveLCAmendment(amendmentId, lcId, 0, "31/12/2027", "31/12/2027", "01/03/2026", "10,000.00", "2,500.00", "", newAmount, "",
+                                   "Shanghai", "Chennai", #2026-09-30#, "", "Ningbo", "", "Raise", "TF-P1", "TF-F1", "Cotton yarn", "0", "1", 5001, Org)
+    End Function
+
     <Fact>
     Public Sub R11_BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
         Db.Exec("DELETE h FROM LCHistory h JOIN BGApplication b ON h.ProductCode = 'BG' AND h.ApplicationId = b.BGApplicationId WHERE b.AccountId = 5011")
@@ -139,6 +144,37 @@ Public Class TradeFinanceTests
         Dim outstanding = svc.Load_OutstandingAmount(5013, Org).Tables(0).Rows.Cast(Of DataRow)().
             Select(Function(r) r("ProductCode") & " " & r("CurrencyCode") & " " & CDec(r("OutstandingAmount")).ToString("0.00"))
         Assert.Equal({"BG USD 800.00", "LC EUR 2000.00", "LC USD 17000.00"}, outstanding)
+    End Sub
+
+    <Fact>
+    Public Sub R14_LC_amendment_is_stored_listed_loaded_updated_and_deleted()
+        ClearLC(5140, 5149)
+        AddLC(5141, 5014, 10000D, "USD", #2099-12-31#, "Accepted")
+        Db.Exec("INSERT INTO LCAmendment (LCApplicationId, NewLCAmount, IsPassed) VALUES (5141, 9000, 1)")
+        Assert.Equal(0, SaveLCAmendment(0, 5141, ""))
+        Dim listed = svc.GetLCAmendment(5014, Org).Tables(0)
+        Assert.Equal(1, listed.Rows.Count)
+        Assert.Equal(12500D, CDec(listed.Rows(0)("NewLCAmount")))
+        Dim id = CInt(listed.Rows(0)("LCAmendmentId"))
+
+        SaveLCAmendment(id, 5141, "11,000.00")
+        Dim row = svc.Load_LCAmendment(id, Org).Tables(0).Rows(0)
+        Assert.Equal(11000D, CDec(row("NewLCAmount")))
+        Assert.Equal(#2027-12-31#, CDate(row("NewLCExpiryDate")))
+        Assert.Equal("Ningbo", row("NewPlaceOfLoading"))
+        Assert.False(CBool(row("IsPartShipments")))
+        Assert.True(CBool(row("IsTransshipment")))
+        Assert.Equal(1, svc.GetLCAmendment(5014, Org).Tables(0).Rows.Count)
+        Dim lc = svc.Load_ByGrid(5141, Org).Tables(0).Rows(0)
+        Assert.Equal("TF5141", lc("LCApplicationNo"))
+        Assert.Equal(10000D, CDec(lc("Amount")))
+
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() SaveLCAmendment(0, 5149, ""))
+        Assert.Contains("No such letter of credit", ex.Message)
+
+        svc.DeleteLcAmendment("5141", CStr(id), Org)
+        Assert.Empty(svc.Load_LCAmendment(id, Org).Tables(0).Rows)
+        Assert.Empty(svc.GetLCAmendment(5014, Org).Tables(0).Rows)
     End Sub
 
 End Class

@@ -407,6 +407,83 @@ BEGIN
   GROUP BY t.ProductCode, t.CurrencyCode ORDER BY t.ProductCode, t.CurrencyCode;
 END$$
 
+-- R14 LC amendment ----------------------------------------------------------------------------------------------
+
+-- The form sends dates and amounts as text: a date as dd/mm/yyyy or yyyy-mm-dd, an amount with or without thousands commas.
+CREATE OR REPLACE FUNCTION tf_TextDate(v VARCHAR(30)) RETURNS DATETIME DETERMINISTIC
+  RETURN IF(v REGEXP '^[0-9]{1,2}/[0-9]{1,2}/[0-9]{4}', STR_TO_DATE(SUBSTRING_INDEX(v, ' ', 1), '%d/%m/%Y'), CAST(v AS DATETIME))$$
+
+CREATE OR REPLACE FUNCTION tf_TextAmount(v VARCHAR(30)) RETURNS DECIMAL(18,2) DETERMINISTIC
+  RETURN CAST(REPLACE(v, ',', '') AS DECIMAL(18,2))$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveLCAmendment(
+  IN LCAmendmentId INT, IN LCApplicationId INT, IN NewLCExpiryDate VARCHAR(30), IN LCAmendmentDate VARCHAR(30),
+  IN OriginalLCAmount VARCHAR(30), IN IncreaseLCAmount VARCHAR(30), IN DecreaseLCAmount VARCHAR(30),
+  IN NewLCAmount VARCHAR(30), IN NewAdditionalAmount VARCHAR(30), IN ShipmentFrom VARCHAR(100), IN ShipmentTo VARCHAR(100),
+  IN LastShipmentDate DATETIME, IN NewShipmentPeriod VARCHAR(100), IN NewPlaceOfLoading VARCHAR(100),
+  IN NewPlaceOfDischarge VARCHAR(100), IN Description VARCHAR(500), IN PrincipleAccountNo VARCHAR(50),
+  IN FeeAccountNo VARCHAR(50), IN GoodsDescription VARCHAR(500), IN IsPartShipments TINYINT(1),
+  IN IsTransshipment TINYINT(1), IN AuthorizedBy INT, IN EnteredBy INT, OUT error VARCHAR(500))
+BEGIN
+  DECLARE original DECIMAL(18,2) DEFAULT tf_TextAmount(OriginalLCAmount);
+  DECLARE newAmount DECIMAL(18,2) DEFAULT IFNULL(tf_TextAmount(NewLCAmount),
+    original + IFNULL(tf_TextAmount(IncreaseLCAmount), 0) - IFNULL(tf_TextAmount(DecreaseLCAmount), 0));
+  SET error = '';
+  IF NOT EXISTS (SELECT 1 FROM LCApplication l WHERE l.LCApplicationId = LCApplicationId) THEN
+    SET error = 'No such letter of credit';
+  ELSEIF IFNULL(LCAmendmentId, 0) = 0 THEN
+    INSERT INTO LCAmendment (LCApplicationId, NewLCExpiryDate, LCAmendmentDate, OriginalLCAmount, IncreaseLCAmount,
+      DecreaseLCAmount, NewLCAmount, NewAdditionalAmount, ShipmentFrom, ShipmentTo, LastShipmentDate, NewShipmentPeriod,
+      NewPlaceOfLoading, NewPlaceOfDischarge, Description, PrincipleAccountNo, FeeAccountNo, GoodsDescription,
+      IsPartShipments, IsTransshipment, AuthorizedBy, EnteredBy)
+    VALUES (LCApplicationId, tf_TextDate(NewLCExpiryDate), tf_TextDate(LCAmendmentDate), original,
+      tf_TextAmount(IncreaseLCAmount), tf_TextAmount(DecreaseLCAmount), newAmount, tf_TextAmount(NewAdditionalAmount),
+      ShipmentFrom, ShipmentTo, LastShipmentDate, NewShipmentPeriod, NewPlaceOfLoading, NewPlaceOfDischarge, Description,
+      PrincipleAccountNo, FeeAccountNo, GoodsDescription, IsPartShipments, IsTransshipment, AuthorizedBy, EnteredBy);
+  ELSE
+    UPDATE LCAmendment a SET a.LCApplicationId = LCApplicationId, a.NewLCExpiryDate = tf_TextDate(NewLCExpiryDate),
+      a.LCAmendmentDate = tf_TextDate(LCAmendmentDate), a.OriginalLCAmount = original,
+      a.IncreaseLCAmount = tf_TextAmount(IncreaseLCAmount), a.DecreaseLCAmount = tf_TextAmount(DecreaseLCAmount),
+      a.NewLCAmount = newAmount, a.NewAdditionalAmount = tf_TextAmount(NewAdditionalAmount), a.ShipmentFrom = ShipmentFrom,
+      a.ShipmentTo = ShipmentTo, a.LastShipmentDate = LastShipmentDate, a.NewShipmentPeriod = NewShipmentPeriod,
+      a.NewPlaceOfLoading = NewPlaceOfLoading, a.NewPlaceOfDischarge = NewPlaceOfDischarge, a.Description = Description,
+      a.PrincipleAccountNo = PrincipleAccountNo, a.FeeAccountNo = FeeAccountNo, a.GoodsDescription = GoodsDescription,
+      a.IsPartShipments = IsPartShipments, a.IsTransshipment = IsTransshipment, a.AuthorizedBy = AuthorizedBy,
+      a.EnteredBy = EnteredBy
+    WHERE a.LCAmendmentId = LCAmendmentId;
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_DeleteLcAmendment(IN Systemid VARCHAR(20), IN id VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  DELETE FROM LCAmendment WHERE LCAmendmentId = id AND (IFNULL(Systemid, '') = '' OR LCApplicationId = Systemid);
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_SB_HD_GetLCAmendment(IN p_Account_Id INT, IN p_passFlag INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT a.LCAmendmentId, a.LCApplicationId, l.LCApplicationNo, a.LCAmendmentDate, a.NewLCAmount, a.NewLCExpiryDate, a.IsPassed
+  FROM LCAmendment a JOIN LCApplication l ON l.LCApplicationId = a.LCApplicationId
+    JOIN LCAccountInfo i ON i.LCApplicationId = a.LCApplicationId
+  WHERE i.accountid = p_Account_Id AND a.IsPassed = IFNULL(p_passFlag, 0) ORDER BY a.LCAmendmentId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_LoadLCAmendment(IN lcAmendmentId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT a.*, l.LCApplicationNo FROM LCAmendment a JOIN LCApplication l ON l.LCApplicationId = a.LCApplicationId
+  WHERE a.LCAmendmentId = lcAmendmentId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_LoadByGridLCAmendment(IN id INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT LCApplicationId, LCApplicationNo, amount AS Amount, lcexpirydate AS LCExpiryDate, ShipmentFrom, ShipmentTo,
+    LastShipmentDate, PlaceOfLoading, PlaceOfDischarge, GoodsDescription, IsPartShipments, IsTransshipment
+  FROM LCApplication WHERE LCApplicationId = id;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
