@@ -177,4 +177,28 @@ Public Class TradeFinanceTests
         Assert.Empty(svc.GetLCAmendment(5014, Org).Tables(0).Rows)
     End Sub
 
+    <Fact>
+    Public Sub R15_LC_amendment_request_is_stored_once_per_LC_and_date()
+        ClearLC(5150, 5159)
+        Db.Exec("DELETE a FROM hd_RequestLCAmendment a JOIN hd_Request r ON r.RequestId = a.RequestId WHERE r.AccountId = 5015")
+        Db.Exec("DELETE FROM hd_Request WHERE AccountId = 5015")
+        AddLC(5151, 5015, 8000D, "USD", #2099-06-30#, "Accepted")
+        AddLC(5152, 5015, 3000D, "USD", #2099-06-30#, "Accepted")
+        Assert.Equal({"TF5151", "TF5152"}, svc.loadLCNumber(5015, Org).Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("LCApplicationNo"))).OrderBy(Function(n) n))
+        Dim lc = svc.load_lcapplicationid("TF5151", Org).Tables(0).Rows(0)
+        Assert.Equal(8000D, CDec(lc("amount")))
+        Assert.Equal(#2099-06-30#, CDate(lc("lcexpirydate")))
+        Assert.Equal(5151, CInt(lc("lcapplicationid")))
+
+        Dim id = svc.Save_LCAmendment(5015, 5015, 5151, "TF5151", "2026-04-01", Org, 0, "Extend expiry", 0)
+        Assert.True(id > 0)
+        Assert.Equal(0, svc.Save_LCAmendment(5015, 5015, 5151, "TF5151", "2026-04-01", Org, 0, "Again", 0))
+        Assert.True(svc.Save_LCAmendment(5015, 5015, 5151, "TF5151", "2026-04-02", Org, 0, "Next day", 0) > id)
+        Assert.Equal(8, CInt(Db.Scalar("SELECT RequestType FROM hd_Request WHERE RequestId = @p0", id)))
+        Dim row = svc.GetLCAmendmentRequestDetails(id).Tables(0).Rows(0)
+        Assert.Equal("LC Amendment Pending", row("statustext"))
+        Assert.Equal("TF5151", row("lcapplicationno"))
+        Assert.Equal(5015, CInt(row("AccountId")))
+    End Sub
+
 End Class

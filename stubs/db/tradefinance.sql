@@ -484,6 +484,32 @@ BEGIN
   FROM LCApplication WHERE LCApplicationId = id;
 END$$
 
+-- R15 LC amendment request (help desk, HO) ------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE Pr_c_CheckLCAmendmentRequest(IN p_loginId INT, IN p_AccountId INT, IN p_LCApplicationID INT,
+  IN p_LCApplicationNo VARCHAR(50), IN p_AmendmentDate DATETIME, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT r.RequestId FROM hd_Request r JOIN hd_RequestLCAmendment a ON a.RequestId = r.RequestId
+  WHERE r.LoginId = p_loginId AND r.AccountId = p_AccountId AND a.LCApplicationID = p_LCApplicationID
+    AND DATE(a.Amendmentdate) = DATE(p_AmendmentDate) AND r.RequestStatusId = 801;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_SaveLCAmendmentRequest(IN p_AccountId INT, IN p_LoginId INT, IN p_OrgElementId INT,
+  IN p_RequestStatusId INT, IN p_RequestDateTime DATETIME, IN p_RequestDetails VARCHAR(1000), IN p_RequestType INT,
+  IN p_LCApplicationID INT, IN p_LCApplicationNo VARCHAR(50), IN p_AmendmentDate DATETIME, IN p_CreatedBy INT,
+  IN p_CreatedOn DATETIME, OUT error VARCHAR(500))
+BEGIN
+  DECLARE newId INT;
+  SET error = '';
+  INSERT INTO hd_Request (LoginId, AccountId, OrgElementId, RequestStatusId, RequestDateTime, RequestDetails, RequestType)
+  VALUES (p_LoginId, p_AccountId, p_OrgElementId, p_RequestStatusId, p_RequestDateTime, p_RequestDetails, p_RequestType);
+  SET newId = LAST_INSERT_ID();
+  INSERT INTO hd_RequestLCAmendment (RequestId, LCApplicationID, lcapplicationno, Amendmentdate, CreatedBy, CreatedOn)
+  VALUES (newId, p_LCApplicationID, p_LCApplicationNo, p_AmendmentDate, p_CreatedBy, p_CreatedOn);
+  SELECT newId AS RequestId;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
