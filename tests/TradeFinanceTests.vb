@@ -201,4 +201,26 @@ Public Class TradeFinanceTests
         Assert.Equal(5015, CInt(row("AccountId")))
     End Sub
 
+    <Fact>
+    Public Sub R16_SG_amendment_is_saved_listed_loaded_and_deleted()
+        ClearSG(5016)
+        SaveSG(5016, "TFBL16", "Hansa Lines", "V16", "Hansa Shipping", "USD", #2026-03-01#, 40000D)
+        Dim sg = SGId(5016, "TFBL16")
+        Assert.Equal("TFBL16", svc.Load_BySGGrid(CStr(sg), Org).Tables(0).Rows(0)("BillOfLadingNo"))
+        Assert.Equal(0, svc.SaveSGAmendment(0, CStr(sg), 40000D, 45, 45000D, "Steel coils, 45 t", 5001, Org))
+        Dim id = CInt(svc.SearchSGAmendment(5016, Org).Tables(0).Rows(0)("SGAmendmentId"))
+        Assert.Equal(id, svc.SaveSGAmendment(id, CStr(sg), 40000D, 50, 50000D, "Steel coils, 50 t", 5001, Org))
+        Dim listed = svc.SearchSGAmendment(5016, Org).Tables(0)
+        Assert.Equal(1, listed.Rows.Count)
+        Dim row = svc.Load_SGAmendmentDetails(CStr(id), Org).Tables(0).Rows(0)
+        Assert.Equal(50000D, CDec(row("NewSGAmount")))
+        Assert.Equal(50, CInt(row("NewSGQty")))
+        Assert.Equal("TFBL16", row("BillOfLadingNo"))
+
+        svc.DeleteSGAmendment(CStr(id), CStr(sg + 1), Org)
+        Assert.Equal(1, svc.SearchSGAmendment(5016, Org).Tables(0).Rows.Count)
+        svc.DeleteSGAmendment(CStr(id), CStr(sg), Org)
+        Assert.Empty(svc.SearchSGAmendment(5016, Org).Tables(0).Rows)
+    End Sub
+
 End Class

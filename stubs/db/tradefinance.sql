@@ -510,6 +510,46 @@ BEGIN
   SELECT newId AS RequestId;
 END$$
 
+-- R16 SG amendment -----------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveSGAmendment(IN SGAmendmentId INT, IN SGApplicationId INT, IN OriginalSGAmount DECIMAL(18,2),
+  IN NewSGQty INT, IN NewSGAmount DECIMAL(18,2), IN NewGoodsDescription VARCHAR(500), IN AuthorizedBy INT, IN EnteredBy INT,
+  IN CreatedBy INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  IF SGAmendmentId IS NULL THEN
+    INSERT INTO SGAmendment (SGApplicationId, OriginalSGAmount, NewSGQty, NewSGAmount, NewGoodsDescription, AuthorizedBy, EnteredBy, CreatedBy)
+    VALUES (SGApplicationId, OriginalSGAmount, NewSGQty, NewSGAmount, NewGoodsDescription, AuthorizedBy, EnteredBy, CreatedBy);
+  ELSE
+    UPDATE SGAmendment a SET a.SGApplicationId = SGApplicationId, a.OriginalSGAmount = OriginalSGAmount, a.NewSGQty = NewSGQty,
+      a.NewSGAmount = NewSGAmount, a.NewGoodsDescription = NewGoodsDescription, a.AuthorizedBy = AuthorizedBy,
+      a.EnteredBy = EnteredBy
+    WHERE a.SGAmendmentId = SGAmendmentId;
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_SB_HD_GetSGAmendment(IN p_Account_Id INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT a.SGAmendmentId, a.SGApplicationId, s.BillOfLadingNo, a.OriginalSGAmount, a.NewSGQty, a.NewSGAmount, a.NewGoodsDescription
+  FROM SGAmendment a JOIN SGApplication s ON s.SGApplicationId = a.SGApplicationId
+  WHERE s.AccountId = p_Account_Id ORDER BY a.SGAmendmentId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_GetSGAmendmentDetails(IN p_SGAmendmentId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT s.*, a.SGAmendmentId, a.OriginalSGAmount, a.NewSGQty, a.NewSGAmount, a.NewGoodsDescription
+  FROM SGAmendment a JOIN SGApplication s ON s.SGApplicationId = a.SGApplicationId
+  WHERE a.SGAmendmentId = p_SGAmendmentId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_SGAmendment_Delete(IN p_SGAmendmentId VARCHAR(20), IN p_SGApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  DELETE FROM SGAmendment WHERE SGAmendmentId = p_SGAmendmentId AND SGApplicationId = p_SGApplicationId;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
