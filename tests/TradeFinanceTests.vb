@@ -223,4 +223,29 @@ Public Class TradeFinanceTests
         Assert.Empty(svc.SearchSGAmendment(5016, Org).Tables(0).Rows)
     End Sub
 
+    <Fact>
+    Public Sub R17_BG_amendment_is_saved_listed_loaded_and_deleted_and_needs_an_amount_change()
+        Db.Exec("DELETE a FROM BGAmendment a JOIN BGApplication b ON a.BGApplicationId = b.BGApplicationId WHERE b.AccountId = 5017")
+        Db.Exec("DELETE FROM BGApplication WHERE AccountId = 5017")
+        SaveBG(5017, "TFBG17", 25000D)
+        Dim bg = BGId(5017, "TFBG17")
+        Assert.Equal("TFBG17", svc.Load_BGByGrid(bg, Org).Tables(0).Rows(0)("BGNo"))
+        Assert.Equal(1, svc.Save_BGAmendment(0, CStr(bg), "TF Traders Ltd", "", "", 25000D, "", "", "", 100D, #2099-06-30#, 5001, Org))
+        Assert.Empty(svc.Search_BGAmendment(5017, Org).Tables(0).Rows)
+
+        ' The new amount is the original plus the increase when the form sends none.
+        Assert.Equal(0, svc.Save_BGAmendment(0, CStr(bg), "TF Traders Ltd", "", "", 25000D, "5000", "", "", 100D, #2099-06-30#, 5001, Org))
+        Dim id = CInt(svc.Search_BGAmendment(5017, Org).Tables(0).Rows(0)("BGAmendmentId"))
+        Assert.Equal(30000D, CDec(svc.Load_BGAmendmentDetails(id, Org).Tables(0).Rows(0)("NewBGAmount")))
+        Assert.Equal(id, svc.Save_BGAmendment(id, CStr(bg), "TF Traders Ltd", "", "", 25000D, "", "2000", "", 150D, #2099-06-30#, 5001, Org))
+        Dim row = svc.Load_BGAmendmentDetails(id, Org).Tables(0).Rows(0)
+        Assert.Equal(23000D, CDec(row("NewBGAmount")))
+        Assert.Equal("TF Traders Ltd", row("NewApplicantName"))
+        Assert.Equal("TFBG17", row("BGNo"))
+        Assert.Equal(1, svc.Search_BGAmendment(5017, Org).Tables(0).Rows.Count)
+
+        svc.DeleteBGAmendment(id, bg, Org)
+        Assert.Empty(svc.Search_BGAmendment(5017, Org).Tables(0).Rows)
+    End Sub
+
 End Class

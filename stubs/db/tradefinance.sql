@@ -550,6 +550,53 @@ BEGIN
   DELETE FROM SGAmendment WHERE SGAmendmentId = p_SGAmendmentId AND SGApplicationId = p_SGApplicationId;
 END$$
 
+-- R17 BG amendment -----------------------------------------------------------------------------------------------
+
+CREATE OR REPLACE PROCEDURE pr_hd_saveBGAmendment(IN BGAmendmentId INT, IN BGApplicationId VARCHAR(20),
+  IN NewApplicantName VARCHAR(200), IN NewApplicantAddress VARCHAR(500), IN NewBeneficiary VARCHAR(200),
+  IN OriginalBGAmount DECIMAL(18,2), IN IncreaseBGAmount DECIMAL(18,2), IN DecreaseBGAmount DECIMAL(18,2),
+  IN NewBGAmount DECIMAL(18,2), IN AmendmentCharges DOUBLE, IN NewBGExpiryDate DATETIME, IN AuthorizedBy INT,
+  IN EnteredBy INT, OUT error VARCHAR(500))
+BEGIN
+  DECLARE newAmount DECIMAL(18,2) DEFAULT IFNULL(NewBGAmount, OriginalBGAmount + IFNULL(IncreaseBGAmount, 0) - IFNULL(DecreaseBGAmount, 0));
+  SET error = '';
+  IF BGAmendmentId IS NULL THEN
+    INSERT INTO BGAmendment (BGApplicationId, NewApplicantName, NewApplicantAddress, NewBeneficiary, OriginalBGAmount,
+      IncreaseBGAmount, DecreaseBGAmount, NewBGAmount, AmendmentCharges, NewBGExpiryDate, AuthorizedBy, EnteredBy)
+    VALUES (BGApplicationId, NewApplicantName, NewApplicantAddress, NewBeneficiary, OriginalBGAmount, IncreaseBGAmount,
+      DecreaseBGAmount, newAmount, AmendmentCharges, NewBGExpiryDate, AuthorizedBy, EnteredBy);
+  ELSE
+    UPDATE BGAmendment a SET a.BGApplicationId = BGApplicationId, a.NewApplicantName = NewApplicantName,
+      a.NewApplicantAddress = NewApplicantAddress, a.NewBeneficiary = NewBeneficiary, a.OriginalBGAmount = OriginalBGAmount,
+      a.IncreaseBGAmount = IncreaseBGAmount, a.DecreaseBGAmount = DecreaseBGAmount, a.NewBGAmount = newAmount,
+      a.AmendmentCharges = AmendmentCharges, a.NewBGExpiryDate = NewBGExpiryDate, a.AuthorizedBy = AuthorizedBy,
+      a.EnteredBy = EnteredBy
+    WHERE a.BGAmendmentId = BGAmendmentId;
+  END IF;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_SB_HD_GetBGAmendment(IN p_Account_Id INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT a.BGAmendmentId, a.BGApplicationId, b.BGNo, a.NewBGAmount, a.NewBGExpiryDate, a.IsPassed
+  FROM BGAmendment a JOIN BGApplication b ON b.BGApplicationId = a.BGApplicationId
+  WHERE b.AccountId = p_Account_Id ORDER BY a.BGAmendmentId;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_GetBgAmendmentByID(IN p_BGAmendmentID INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT a.*, b.BGNo, b.ApplicantName, b.ApplicantAddress, b.Beneficiary, b.GuranteeAmount, b.Currency, b.ExpiryDate
+  FROM BGAmendment a JOIN BGApplication b ON b.BGApplicationId = a.BGApplicationId
+  WHERE a.BGAmendmentId = p_BGAmendmentID;
+END$$
+
+CREATE OR REPLACE PROCEDURE Pr_HD_BGAmendment_Delete(IN p_BGAmendmentId INT, IN p_BGApplicationId INT, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  DELETE FROM BGAmendment WHERE BGAmendmentId = p_BGAmendmentId AND BGApplicationId = p_BGApplicationId;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
