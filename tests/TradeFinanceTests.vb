@@ -17,6 +17,12 @@ Public Class TradeFinanceTests
         Return CInt(svc.SearchBGApplication(accountId, Org).Tables(0).Select("BGNo = '" & bgNo & "'")(0)("BGApplicationId"))
     End Function
 
+    Private Shared Sub ClearBG(accountId As Integer)
+        Db.Exec("DELETE h FROM LCHistory h JOIN BGApplication b ON h.ProductCode = 'BG' AND h.ApplicationId = b.BGApplicationId WHERE b.AccountId = @p0", accountId)
+        Db.Exec("DELETE a FROM BGAmendment a JOIN BGApplication b ON a.BGApplicationId = b.BGApplicationId WHERE b.AccountId = @p0", accountId)
+        Db.Exec("DELETE FROM BGApplication WHERE AccountId = @p0", accountId)
+    End Sub
+
     Private Function SaveSG(accountId As Integer, billNo As String, shipper As String, voyage As String, company As String, currency As String,
                             shipped As Date, amount As Decimal, Optional id As Integer = 0) As Integer
         Return svc.SaveSGApplication(accountId, id, "False", "True", "False", "TF Imports", "2 Dock Rd", "TF-ACC-1", "TFREF", "555-0100",
@@ -58,8 +64,7 @@ Public Class TradeFinanceTests
 
     <Fact>
     Public Sub R11_BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
-        Db.Exec("DELETE h FROM LCHistory h JOIN BGApplication b ON h.ProductCode = 'BG' AND h.ApplicationId = b.BGApplicationId WHERE b.AccountId = 5011")
-        Db.Exec("DELETE FROM BGApplication WHERE AccountId = 5011")
+        ClearBG(5011)
         Assert.Contains(CType(svc, IRequest).BindBgType(Org).Tables(0).Rows.Cast(Of DataRow)(), Function(r) CStr(r("BGTypeName")) = "Bid Bond")
         SaveBG(5011, "TFBG11A", 25000D)
         SaveBG(5011, "TFBG11B", 1000D)
@@ -122,7 +127,7 @@ Public Class TradeFinanceTests
     <Fact>
     Public Sub R13_LC_is_submitted_answered_and_summed_into_the_outstanding_amount()
         ClearLC(5130, 5139)
-        Db.Exec("DELETE FROM BGApplication WHERE AccountId = 5013")
+        ClearBG(5013)
         AddLC(5131, 5013, 10000D, "USD", #2099-12-31#, "Saved")
         AddLC(5132, 5013, 5000D, "USD", #2099-12-31#, "Accepted")
         AddLC(5133, 5013, 9000D, "USD", #2020-12-31#, "Accepted")
@@ -225,8 +230,7 @@ Public Class TradeFinanceTests
 
     <Fact>
     Public Sub R17_BG_amendment_is_saved_listed_loaded_and_deleted_and_needs_an_amount_change()
-        Db.Exec("DELETE a FROM BGAmendment a JOIN BGApplication b ON a.BGApplicationId = b.BGApplicationId WHERE b.AccountId = 5017")
-        Db.Exec("DELETE FROM BGApplication WHERE AccountId = 5017")
+        ClearBG(5017)
         SaveBG(5017, "TFBG17", 25000D)
         Dim bg = BGId(5017, "TFBG17")
         Assert.Equal("TFBG17", svc.Load_BGByGrid(bg, Org).Tables(0).Rows(0)("BGNo"))
@@ -246,6 +250,78 @@ Public Class TradeFinanceTests
 
         svc.DeleteBGAmendment(id, bg, Org)
         Assert.Empty(svc.Search_BGAmendment(5017, Org).Tables(0).Rows)
+    End Sub
+
+    Private Sub SetUpInquiry()
+        ClearLC(5180, 5189)
+        ClearSG(5018)
+        ClearBG(5018)
+        AddLC(5181, 5018, 1000D, "USD", #2099-12-31#, "Saved", "Orient Mills", "TFR-A", True, #2026-05-10#)
+        AddLC(5182, 5018, 2000D, "EUR", #2099-12-31#, "Saved", "Delta Cotton", "TFR-B", False, #2026-08-20#)
+        AddLC(5183, 5019, 3000D, "EUR", #2099-12-31#, "Saved", "Delta Cotton", "TFR-B", False, #2026-08-20#)
+        SaveSG(5018, "TFBL18A", "Hansa Lines", "V18A", "Hansa Shipping", "USD", #2026-03-01#, 100D)
+        SaveSG(5018, "TFBL18B", "Nordic Carriers", "V18B", "Nordic Freight", "EUR", #2026-07-15#, 200D)
+        SaveBG(5018, "TFBG18A", 300D)
+        Db.Exec("INSERT INTO BGApplication (AccountId, ApplicantName, BGNo, Purpose, Beneficiary, Currency, GuranteeAmount, SanctionDate, ExpiryDate, Status) " &
+                "VALUES (5018, 'Bay Builders', 'TFBG18B', 'Advance', 'City Council', 'EUR', 400, '2026-06-01', '2027-06-01', 'Saved')")
+    End Sub
+
+    <Fact>
+    Public Sub R18_inquiries_list_the_accounts_applications_with_their_details_and_history()
+        SetUpInquiry()
+        Dim sg = SGId(5018, "TFBL18A")
+        Dim bg = BGId(5018, "TFBG18A")
+        Assert.Equal({5181, 5182}, Ids(svc.Load_LCInquiry(5018, Nothing, "", "", "", "", "", "", Org).Tables(0), "LCApplicationId"))
+        Assert.Equal(2, svc.Load_SGInquiry(5018, "", "", "", "", "", "", "", "", Org).Tables(0).Rows.Count)
+        Assert.Equal(2, svc.Load_BGInquiry(5018, "", "", "", "", "", "", "", "", "", "", Org).Tables(0).Rows.Count)
+
+        Assert.Equal("TF5181", svc.Load_LcInquiryDeatils("5181", Org).Tables(0).Rows(0)("LCApplicationNo"))
+        Assert.Equal("TFBL18A", svc.Load_SgInquiryDeatils(CStr(sg), Org).Tables(0).Rows(0)("BillOfLadingNo"))
+        Assert.Equal("TFBG18A", svc.Load_BgInquiryDeatils(CStr(bg), Org).Tables(0).Rows(0)("BGNo"))
+
+        svc.SubmitLc("5181", 5001, "5181", Org)
+        svc.SubmitSG(CStr(sg), 5001, CStr(sg), Org)
+        svc.SubmitBG(CStr(bg), 5001, CStr(bg), Org)
+        Assert.Equal("Submitted", svc.Load_LcHistoryDeatils("5181", Org).Tables(0).Rows(0)("Action"))
+        Assert.Equal("Submitted", svc.Load_SgHistoryDeatils(CStr(sg), Org).Tables(0).Rows(0)("Action"))
+        Assert.Equal(5001, CInt(svc.Load_BgHistoryDeatils(CStr(bg), Org).Tables(0).Rows(0)("UserId")))
+        Assert.Empty(svc.Load_LcHistoryDeatils("5182", Org).Tables(0).Rows)
+    End Sub
+
+    <Fact>
+    Public Sub Inquiries_filter_by_each_field_and_by_the_date_bounds()
+        SetUpInquiry()
+        Dim lc = Function(isImport As String, id As String, ref As String, beneficiary As String, currency As String, fromDate As String, toDate As String) _
+            Ids(svc.Load_LCInquiry(5018, isImport, id, ref, beneficiary, currency, fromDate, toDate, Org).Tables(0), "LCApplicationId")
+        Assert.Equal({5182}, lc(Nothing, "5182", "", "", "", "", ""))
+        Assert.Equal({5181}, lc(Nothing, "", "TFR-A", "", "", "", ""))
+        Assert.Equal({5182}, lc(Nothing, "", "", "Delta", "", "", ""))
+        Assert.Equal({5182}, lc(Nothing, "", "", "", "EUR", "", ""))
+        Assert.Equal({5181}, lc(Nothing, "", "", "", "", "2026-05-10", "2026-05-10"))
+        Assert.Equal({5182}, lc("False", "", "", "", "", "", ""))
+
+        Dim a = SGId(5018, "TFBL18A"), b = SGId(5018, "TFBL18B")
+        Dim sg = Function(id As String, applicant As String, shipper As String, voyage As String, company As String, currency As String, fromDate As String, toDate As String) _
+            Ids(svc.Load_SGInquiry(5018, id, applicant, shipper, voyage, company, currency, fromDate, toDate, Org).Tables(0), "SGApplicationId")
+        Assert.Equal({b}, sg(CStr(b), "", "", "", "", "", "", ""))
+        Assert.Empty(sg("", "Nobody", "", "", "", "", "", ""))
+        Assert.Equal({a}, sg("", "", "Hansa", "", "", "", "", ""))
+        Assert.Equal({b}, sg("", "", "", "V18B", "", "", "", ""))
+        Assert.Equal({a}, sg("", "", "", "", "Hansa Ship", "", "", ""))
+        Assert.Equal({b}, sg("", "", "", "", "", "EUR", "", ""))
+        Assert.Equal({b}, sg("", "", "", "", "", "", "2026-07-01", "2026-07-15"))
+
+        Dim c = BGId(5018, "TFBG18A"), d = BGId(5018, "TFBG18B")
+        Dim bg = Function(id As String, applicant As String, beneficiary As String, purpose As String, no As String, currency As String, fromSanction As String, toSanction As String, fromExpiry As String, toExpiry As String) _
+            Ids(svc.Load_BGInquiry(5018, id, applicant, beneficiary, purpose, no, currency, fromSanction, toSanction, fromExpiry, toExpiry, Org).Tables(0), "BGApplicationId")
+        Assert.Equal({d}, bg(CStr(d), "", "", "", "", "", "", "", "", ""))
+        Assert.Equal({d}, bg("", "Bay", "", "", "", "", "", "", "", ""))
+        Assert.Equal({c}, bg("", "", "Port", "", "", "", "", "", "", ""))
+        Assert.Equal({d}, bg("", "", "", "Advance", "", "", "", "", "", ""))
+        Assert.Equal({c}, bg("", "", "", "", "TFBG18A", "", "", "", "", ""))
+        Assert.Equal({d}, bg("", "", "", "", "", "EUR", "", "", "", ""))
+        Assert.Equal({c}, bg("", "", "", "", "", "", "2026-01-01", "2026-01-31", "", ""))
+        Assert.Equal({d}, bg("", "", "", "", "", "", "", "", "2027-01-01", "2027-12-31"))
     End Sub
 
 End Class

@@ -597,6 +597,87 @@ BEGIN
   DELETE FROM BGAmendment WHERE BGAmendmentId = p_BGAmendmentId AND BGApplicationId = p_BGApplicationId;
 END$$
 
+-- R18 inquiry: a NULL or '' filter means any; text is matched with LIKE, dates against the range.
+CREATE OR REPLACE PROCEDURE pr_hd_GetLCInquiry(IN p_AccountId INT, IN p_lcApplicationId INT, IN p_ReferenceNo VARCHAR(50),
+  IN p_BeneficiaryName VARCHAR(200), IN p_CurrencyCode VARCHAR(3), IN p_FromShipmentDate DATETIME,
+  IN p_ToShipmentDate DATETIME, IN p_IsImport TINYINT(1), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT l.LCApplicationId, l.LCApplicationNo, l.ReferenceNo, l.BeneficiaryName, l.CurrencyCode, l.amount AS Amount,
+    l.LastShipmentDate, l.lcexpirydate AS LCExpiryDate, l.IsImport, l.Status
+  FROM LCApplication l JOIN LCAccountInfo i ON i.LCApplicationId = l.LCApplicationId
+  WHERE i.accountid = p_AccountId
+    AND (p_lcApplicationId IS NULL OR l.LCApplicationId = p_lcApplicationId)
+    AND (IFNULL(p_ReferenceNo, '') = '' OR l.ReferenceNo LIKE CONCAT('%', p_ReferenceNo, '%'))
+    AND (IFNULL(p_BeneficiaryName, '') = '' OR l.BeneficiaryName LIKE CONCAT('%', p_BeneficiaryName, '%'))
+    AND (IFNULL(p_CurrencyCode, '') = '' OR l.CurrencyCode = p_CurrencyCode)
+    AND (p_FromShipmentDate IS NULL OR DATE(l.LastShipmentDate) >= DATE(p_FromShipmentDate))
+    AND (p_ToShipmentDate IS NULL OR DATE(l.LastShipmentDate) <= DATE(p_ToShipmentDate))
+    AND (p_IsImport IS NULL OR l.IsImport = p_IsImport)
+  ORDER BY l.LCApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetSGInquiry(IN p_AccountId INT, IN p_sgApplicationId INT, IN p_ApplicantName VARCHAR(200),
+  IN p_ShipperName VARCHAR(200), IN p_VoyageFlightNo VARCHAR(50), IN p_ShipperCompanyName VARCHAR(200),
+  IN p_CurrencyCode VARCHAR(20), IN p_FromShipmentDate DATETIME, IN p_ToShipmentDate DATETIME, OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT SGApplicationId, ApplicantName, ShipperName, BillOfLadingNo, VoyageFlightNo, ShippingCompanyName, GoodsAmount,
+    GoodsCurrency, ShipmentDate, Status
+  FROM SGApplication
+  WHERE AccountId = p_AccountId
+    AND (p_sgApplicationId IS NULL OR SGApplicationId = p_sgApplicationId)
+    AND (IFNULL(p_ApplicantName, '') = '' OR ApplicantName LIKE CONCAT('%', p_ApplicantName, '%'))
+    AND (IFNULL(p_ShipperName, '') = '' OR ShipperName LIKE CONCAT('%', p_ShipperName, '%'))
+    AND (IFNULL(p_VoyageFlightNo, '') = '' OR VoyageFlightNo LIKE CONCAT('%', p_VoyageFlightNo, '%'))
+    AND (IFNULL(p_ShipperCompanyName, '') = '' OR ShippingCompanyName LIKE CONCAT('%', p_ShipperCompanyName, '%'))
+    AND (IFNULL(p_CurrencyCode, '') = '' OR GoodsCurrency = p_CurrencyCode)
+    AND (p_FromShipmentDate IS NULL OR DATE(ShipmentDate) >= DATE(p_FromShipmentDate))
+    AND (p_ToShipmentDate IS NULL OR DATE(ShipmentDate) <= DATE(p_ToShipmentDate))
+  ORDER BY SGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetBGInquiry(IN p_AccountId INT, IN p_bgApplicationId INT, IN p_ApplicantName VARCHAR(200),
+  IN p_Beneficiary VARCHAR(200), IN p_Purpose VARCHAR(500), IN p_BGNo VARCHAR(50), IN p_CurrencyCode VARCHAR(20),
+  IN p_FromSanctionDate DATETIME, IN p_ToSanctionDate DATETIME, IN p_FromExpiryDate DATETIME, IN p_ToExpiryDate DATETIME,
+  OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT BGApplicationId, BGNo, ApplicantName, Beneficiary, Purpose, GuranteeAmount, Currency, SanctionDate, ExpiryDate, Status
+  FROM BGApplication
+  WHERE AccountId = p_AccountId
+    AND (p_bgApplicationId IS NULL OR BGApplicationId = p_bgApplicationId)
+    AND (IFNULL(p_ApplicantName, '') = '' OR ApplicantName LIKE CONCAT('%', p_ApplicantName, '%'))
+    AND (IFNULL(p_Beneficiary, '') = '' OR Beneficiary LIKE CONCAT('%', p_Beneficiary, '%'))
+    AND (IFNULL(p_Purpose, '') = '' OR Purpose LIKE CONCAT('%', p_Purpose, '%'))
+    AND (IFNULL(p_BGNo, '') = '' OR BGNo LIKE CONCAT('%', p_BGNo, '%'))
+    AND (IFNULL(p_CurrencyCode, '') = '' OR Currency = p_CurrencyCode)
+    AND (p_FromSanctionDate IS NULL OR DATE(SanctionDate) >= DATE(p_FromSanctionDate))
+    AND (p_ToSanctionDate IS NULL OR DATE(SanctionDate) <= DATE(p_ToSanctionDate))
+    AND (p_FromExpiryDate IS NULL OR DATE(ExpiryDate) >= DATE(p_FromExpiryDate))
+    AND (p_ToExpiryDate IS NULL OR DATE(ExpiryDate) <= DATE(p_ToExpiryDate))
+  ORDER BY BGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT l.*, i.accountid AS AccountId FROM LCApplication l LEFT JOIN LCAccountInfo i ON i.LCApplicationId = l.LCApplicationId
+  WHERE l.LCApplicationId = lcApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetSGDetails(IN SGApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM SGApplication s WHERE s.SGApplicationId = SGApplicationId;
+END$$
+
+CREATE OR REPLACE PROCEDURE pr_hd_GetBGDetails(IN BGApplicationId VARCHAR(20), OUT error VARCHAR(500))
+BEGIN
+  SET error = '';
+  SELECT * FROM BGApplication b WHERE b.BGApplicationId = BGApplicationId;
+END$$
+
 -- R18 history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
