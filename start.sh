@@ -8,7 +8,7 @@ need=""
 for p in mono-complete mono-fastcgi-server4 nginx-light mariadb-server python3-aiosmtpd; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
-[ -z "$need" ] || { apt-get update && apt-get install -y $need; }
+[ -z "$need" ] || { apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y $need; }
 dotnet build "$top/src/MelleLio.WsHelpDesk.vbproj" -nologo -v q
 bash "$top/stubs/db/start.sh"
 if ! (exec 3<>/dev/tcp/127.0.0.1/2525) 2>/dev/null; then

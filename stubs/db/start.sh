@@ -5,7 +5,7 @@ set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run=$(mkdir -p "$here/../../.run" && cd "$here/../../.run" && pwd)
 data=$run/db
-command -v mariadbd >/dev/null || { apt-get update && apt-get install -y mariadb-server; }
+command -v mariadbd >/dev/null || { apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mariadb-server; }
 if [ ! -d "$data/mysql" ]; then
   mariadb-install-db --no-defaults --user=root --datadir="$data" --auth-root-authentication-method=normal \
     --skip-test-db --lower-case-table-names=1 >"$run/db-install.log"
