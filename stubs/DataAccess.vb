@@ -268,7 +268,7 @@ Namespace Tssipl.Practices.EnterpriseLibrary.Data
             Loop
             If operands.Count < 2 OrElse Not hasLiteral Then Return False
             tokens.RemoveRange(start, last - start + 1)
-            tokens.Insert(start, "CONCAT(" & String.Join(", ", operands) & ")")
+            tokens.Insert(start, "CONCAT(" & String.Join(", ", operands.Select(Function(o) Translate(o))) & ")")
             Return True
         End Function
 
