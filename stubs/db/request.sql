@@ -473,8 +473,6 @@ INSERT IGNORE INTO b_Code (CodeId, Description, Maincode) VALUES
 INSERT IGNORE INTO g_AccountHead (AccountHeadId, HeadName, AccountTypeCode, currencyid) VALUES
   (811, 'Personal Loan', 81, NULL), (812, 'Education Loan', 81, NULL),
   (961, 'Home Loan', 1354, NULL), (962, 'Loan against Deposit', 1354, NULL);
-INSERT IGNORE INTO p_scheme (schemeid, name) VALUES (31, 'Equated Monthly Instalment'), (33, 'Flat Rate'), (36, 'Reducing Balance');
-INSERT IGNORE INTO p_schemedetails (schemeid, calculationtypeid) VALUES (31, 1031), (33, 1033), (36, 1036);
 INSERT IGNORE INTO g_BankList (BankListId, BankName) VALUES ('STB', 'State Bank'), ('HDB', 'Harbour Bank'), ('CNB', 'Canal Bank');
 INSERT IGNORE INTO g_BankBranch (BranchId, BankListId, BranchName, IFSCCode) VALUES
   ('STB001', 'STB', 'Main Street', 'STBK0000001'), ('STB002', 'STB', 'Market Road', 'STBK0000002'),
