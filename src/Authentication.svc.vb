@@ -330,7 +330,7 @@ Public Class Authentication
             Try
                 connection.Open()
                 tran = connection.BeginTransaction()
-                returnedValue = ValidateAndUpdatePassword(False, LoginId, oldSignPwd, newSignPwd, confirmedSignPwd, errorStr, IS_TRANPASSWORD_REQUIRED)
+                returnedValue = ValidateAndUpdatePassword(False, LoginId, oldSignPwd, newSignPwd, confirmedSignPwd, tran, errorStr, IS_TRANPASSWORD_REQUIRED)
                 If returnedValue = False AndAlso Not String.IsNullOrEmpty(errorStr) Then
                     erroRelation = 1  'ePasswordRelation.SignInPassword
                     tran.Rollback()
@@ -338,7 +338,7 @@ Public Class Authentication
                 End If
 
                 If CType(IS_TRANPASSWORD_REQUIRED, Boolean) Then
-                    returnedValue = ValidateAndUpdatePassword(True, LoginId, oldTrPwd, newTrPwd, confirmedTrPwd, errorStr, IS_TRANPASSWORD_REQUIRED)
+                    returnedValue = ValidateAndUpdatePassword(True, LoginId, oldTrPwd, newTrPwd, confirmedTrPwd, tran, errorStr, IS_TRANPASSWORD_REQUIRED)
                 End If
                 If returnedValue = False AndAlso Not String.IsNullOrEmpty(errorStr) Then
                     erroRelation = 2 'ePasswordRelation.TransactionPassword

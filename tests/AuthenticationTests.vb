@@ -143,6 +143,7 @@ Public Class AuthenticationTests
         Assert.False(auth.ValidateLoginAndPwdUpdateBoth("1004", "Old1pass", "New2pass", "New2pass", "Bad1pass", "Tran2pass", "Tran2pass", err2, relation, "1"))
         Assert.Equal(2, relation)
         Assert.Equal("Invalid old password.", err2)
+        SignIn("au1004", "Old1pass")
     End Sub
 
     <Fact>
