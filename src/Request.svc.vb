@@ -2206,6 +2206,7 @@ Public Class Request
             CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstInstDate", firstInstallmentDate)
             CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstIntInstDate", firstInterestInstallmentDate)
             CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_period", loanPeriod.ToString())
+            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_periodUnit", loanPeriodUnit)
             CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_rate", interestRate)
 
             If (Integer.Parse(method) = Integer.Parse(1037)) Then

@@ -15,6 +15,10 @@ Public Class CalculatorTests
         Assert.Equal(New Date(2026, 2, 1), CDate(chart.Rows(0)("InstallmentDate")))
         Assert.Equal("12000.00 120.00 946.19 1066.19 11053.81", Row(chart, 0, "OpeningBalance", "Interest", "Principal", "Installment", "ClosingBalance"))
         Assert.Equal("1055.58 10.56 1066.14 0.00", Row(chart, 11, "OpeningBalance", "Interest", "Installment", "ClosingBalance"))
+        ' opened on a month end: the instalments fall on the month ends, and the first month's interest is a whole month's
+        Dim monthEnds = New Request().GetEMIChart(New Date(2026, 1, 31), 60000, 12, 0, 6).Tables(0)
+        Assert.Equal({28, 31, 30, 31, 30, 31}, monthEnds.Rows.Cast(Of DataRow)().Select(Function(r) CDate(r("InstallmentDate")).Day))
+        Assert.Equal("600.00", Row(monthEnds, 0, "Interest"))
     End Sub
 
     ' 10,000 at 10% for 12 months compounded quarterly: 10000*1.025^4 = 11,038.13.
@@ -79,6 +83,8 @@ Public Class CalculatorTests
         Assert.Equal(New Date(2026, 3, 1), CDate(chart.Rows(1)("InstallmentDate")))
         Assert.True(chart.Rows.Cast(Of DataRow)().All(Function(r) CDec(r("Principal")) = 1000))
         Assert.Equal({0D, 0D, 330D, 0D, 0D, 240D, 0D, 0D, 150D, 0D, 0D, 60D}, chart.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("Interest"))))
+        ' with no instalment count, a loan period of 1 year (unit 3) gives 12 monthly instalments
+        Assert.Equal(12, New Request().GetAmortizationChart(1031, 0, 0, 1, 1, 0, 120000, Jan1, New Date(2026, 2, 1), New Date(2026, 2, 1), 1, 3, 10).Tables(0).Rows.Count)
     End Sub
 
     ' 12,000 over 12 months: 1037 with 780 of total interest and 1038 with a sale value of 12,780 both give 1,000 + 65;

@@ -6,24 +6,38 @@
 -- balance B is B*R*m/1200, or compounded every c months when a compounding frequency c is given.
 DELIMITER $$
 
--- A repayment schedule: one row per principal or interest date, computed from the inputs.
+-- Months from a to b: whole months (a month end to the next month end counts as one), then days at 12/365 of a month.
+CREATE OR REPLACE FUNCTION fn_MonthsBetween(a DATE, b DATE) RETURNS DOUBLE DETERMINISTIC
+BEGIN
+  DECLARE m INT DEFAULT TIMESTAMPDIFF(MONTH, a, b);
+  IF a + INTERVAL (m + 1) MONTH <= b THEN
+    SET m = m + 1;
+  END IF;
+  RETURN m + DATEDIFF(b, a + INTERVAL m MONTH) * 12e0 / 365;
+END$$
+
+-- A repayment schedule: one row per principal or interest date, computed from the inputs. The k-th date of each
+-- series is k periods on from its first date (or from the disbursement, one period before a first date not given),
+-- and interest runs for the months between the dates' places in their series.
 CREATE OR REPLACE PROCEDURE pr_b_getRepaySch(IN p_method INT, IN p_noOfInstl INT, IN p_PrinRepayFreq INT, IN p_IntRepayFreq INT,
   IN p_CompFreq INT, IN p_amount DECIMAL(18,2), IN p_disbDate DATE, IN p_firstInstDate DATE, IN p_firstIntInstDate DATE,
   IN p_period VARCHAR(20), IN p_periodUnit INT, IN p_rate DOUBLE, IN p_totalInterest DECIMAL(18,2),
   IN p_saleValue DECIMAL(18,2), IN p_rentalAmount DECIMAL(18,2), OUT error VARCHAR(500))
 BEGIN
-  DECLARE pf, f, n, k, j, r INT DEFAULT 0;
-  DECLARE fp, fi, pd, idt, prev, d DATE;
+  DECLARE pf, f, n, k, j, r, op, oi INT DEFAULT 0;
+  DECLARE bp, bi, pd, idt, d DATE;
   DECLARE bal, prin, intr, emi DECIMAL(18,2) DEFAULT 0;
-  DECLARE i, acc, mon, total DOUBLE DEFAULT 0;
+  DECLARE i, acc, mon, total, pp, ip, prev DOUBLE DEFAULT 0;
   SET error = '';
   SET pf = IF(p_PrinRepayFreq > 0, p_PrinRepayFreq, 1);
   SET f = IF(p_method IN (1033, 1036) AND p_IntRepayFreq > 0, p_IntRepayFreq, pf);
   SET mon = CASE p_periodUnit WHEN 1 THEN p_period * 12e0 / 365 WHEN 3 THEN p_period * 12e0 ELSE p_period * 1e0 END;
   SET n = IF(p_noOfInstl > 0, p_noOfInstl, FLOOR(mon / pf));
-  SET fp = IF(p_firstInstDate > p_disbDate, p_firstInstDate, p_disbDate + INTERVAL pf MONTH);
-  SET fi = IF(p_method NOT IN (1033, 1036), fp, IF(p_firstIntInstDate > p_disbDate, p_firstIntInstDate, p_disbDate + INTERVAL f MONTH));
-  SET pd = fp, idt = fi, prev = p_disbDate, bal = p_amount;
+  -- each series' base date, its offset in periods and its place in months from the disbursement
+  SET op = IF(p_firstInstDate > p_disbDate, 0, 1), bp = IF(op = 0, p_firstInstDate, p_disbDate);
+  SET oi = IF(p_method NOT IN (1033, 1036), op, IF(p_firstIntInstDate > p_disbDate, 0, 1));
+  SET bi = IF(p_method NOT IN (1033, 1036), bp, IF(oi = 0, p_firstIntInstDate, p_disbDate));
+  SET pp = fn_MonthsBetween(p_disbDate, bp), ip = fn_MonthsBetween(p_disbDate, bi), bal = p_amount;
   SET i = IF(p_CompFreq > 0, POW(1 + p_rate * p_CompFreq / 1200, pf * 1e0 / p_CompFreq) - 1, p_rate * pf / 1200);
   IF n < 1 THEN
     SET error = 'Give the number of instalments or a loan period of at least one instalment';
@@ -36,18 +50,18 @@ BEGIN
   CREATE TEMPORARY TABLE t_RepaySch (InstallmentNo INT, InstallmentDate DATE, OpeningBalance DECIMAL(18,2),
     Principal DECIMAL(18,2), Interest DECIMAL(18,2), Installment DECIMAL(18,2), ClosingBalance DECIMAL(18,2));
   WHILE k < n AND bal > 0 DO
-    SET d = LEAST(pd, idt);
-    SET mon = TIMESTAMPDIFF(MONTH, prev, d) + DATEDIFF(d, prev + INTERVAL TIMESTAMPDIFF(MONTH, prev, d) MONTH) * 12e0 / 365;
+    SET pd = bp + INTERVAL (k + op) * pf MONTH, idt = bi + INTERVAL (j + oi) * f MONTH, d = LEAST(pd, idt);
+    SET mon = IF(d = idt, ip + (j + oi) * f, pp + (k + op) * pf) - prev;
     SET acc = IF(p_CompFreq > 0, (acc + bal) * POW(1 + p_rate * p_CompFreq / 1200, mon / p_CompFreq) - bal, acc + bal * p_rate * mon / 1200);
-    SET prev = d, prin = 0, intr = 0;
+    SET prev = prev + mon, prin = 0, intr = 0;
     IF d = idt OR (d = pd AND k = n - 1) THEN
       SET intr = ROUND(acc, 2), acc = 0;
     END IF;
     IF d = idt THEN
-      SET j = j + 1, idt = fi + INTERVAL j * f MONTH;
+      SET j = j + 1;
     END IF;
     IF d = pd THEN
-      SET k = k + 1, pd = fp + INTERVAL k * pf MONTH;
+      SET k = k + 1;
       IF p_method IN (1037, 1038) THEN
         SET intr = ROUND(total * k / n, 2) - ROUND(total * (k - 1) / n, 2);
       END IF;
@@ -82,7 +96,7 @@ BEGIN
     SET n = LEAST(n, FLOOR(TIMESTAMPDIFF(MONTH, fp, p_expiryDate) / f) + 1);
   END IF;
   CALL pr_b_getRepaySch(IF(p_emiCalculationType IN (1033, 1036), 1033, 1031), n, f, f, p_interestCompoundingFrequency,
-    p_disbursedAmount, p_disbursementDate, fp, fp, p_periodInMonths, 2, p_interestRate, NULL, NULL, NULL, error);
+    p_disbursedAmount, p_disbursementDate, p_firstInstallmentDate, p_firstInstallmentDate, p_periodInMonths, 2, p_interestRate, NULL, NULL, NULL, error);
 END$$
 
 -- FD and RD reckoner: interest and maturity amount.
