@@ -78,11 +78,16 @@ Public Class ClientTests
     End Sub
 
     <Fact>
-    Public Sub Transfer_refuses_an_amount_above_the_balance_or_an_unknown_account()
+    Public Sub Transfer_refuses_an_amount_above_the_balance_or_an_unknown_or_inactive_account()
         Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Call New FundTransfer().Transfer("CL2002", "CL2001", 1000.01D, "too much"))
         Assert.Contains("Insufficient balance.", ex.Message)
         ex = Assert.ThrowsAny(Of Exception)(Sub() Call New FundTransfer().Transfer("CL2001", "CL2999", 10D, "nobody"))
         Assert.Contains("To account not found.", ex.Message)
+        Db.Exec("UPDATE b_Account SET IsActive = 0 WHERE AccountId = 2002")
+        ex = Assert.ThrowsAny(Of Exception)(Sub() Call New FundTransfer().Transfer("CL2002", "CL2001", 10D, "closed"))
+        Assert.Contains("From account is inactive.", ex.Message)
+        ex = Assert.ThrowsAny(Of Exception)(Sub() Call New FundTransfer().Transfer("CL2001", "CL2002", 10D, "closed"))
+        Assert.Contains("To account is inactive.", ex.Message)
         Assert.Equal(5000D, Balance(2001))
         Assert.Equal(1000D, Balance(2002))
     End Sub
@@ -100,6 +105,9 @@ Public Class ClientTests
         Assert.Equal("99", New FDAccountOpening().GetMessage(2999, 2001, 5000D, 12, "2003"))
         Assert.Equal("02", New FDAccountOpening().GetMessage(51, 0, 5000D, 12, "2003"))
         Assert.Equal("03", New FDAccountOpening().GetMessage(51, 2001, 0D, 12, "2003"))
+        ' scheme 4003 counts its period in days
+        number = New FDAccountOpening().GetMessage(4003, 2001, 5000D, 90, "2003")
+        Assert.Equal(90, CInt(Db.Scalar("SELECT DATEDIFF(MaturityDate, OpenDate) FROM d_DepositAccount WHERE AccountNumber = @p0", number)))
     End Sub
 
     <Fact>

@@ -125,14 +125,19 @@ CREATE OR REPLACE PROCEDURE pr_hd_fundTransferGetInfo(IN p_fromAccountNumber VAR
   IN p_amount DECIMAL(18,2), IN p_remarks VARCHAR(300), IN p_userid INT, OUT error VARCHAR(500))
 BEGIN
   DECLARE v_fromId, v_fromOrg, v_toId, v_toOrg INT;
+  DECLARE v_fromActive, v_toActive TINYINT;
   DECLARE v_balance DECIMAL(18,2);
   DECLARE v_fromCon, v_toCon VARCHAR(100);
-  SELECT g.AccountId, g.OrgElementId, g.Balance, o.ConnectionStringName INTO v_fromId, v_fromOrg, v_balance, v_fromCon
-  FROM g_globalAccount g LEFT JOIN g_OrgElement o ON o.OrgElementId = g.OrgElementId WHERE g.AccountNumberForDisplay = p_fromAccountNumber;
-  SELECT g.AccountId, g.OrgElementId, o.ConnectionStringName INTO v_toId, v_toOrg, v_toCon
-  FROM g_globalAccount g LEFT JOIN g_OrgElement o ON o.OrgElementId = g.OrgElementId WHERE g.AccountNumberForDisplay = p_toAccountNumber;
+  SELECT g.AccountId, g.OrgElementId, g.Balance, o.ConnectionStringName, a.IsActive INTO v_fromId, v_fromOrg, v_balance, v_fromCon, v_fromActive
+  FROM g_globalAccount g LEFT JOIN g_OrgElement o ON o.OrgElementId = g.OrgElementId LEFT JOIN b_Account a ON a.AccountId = g.AccountId
+  WHERE g.AccountNumberForDisplay = p_fromAccountNumber;
+  SELECT g.AccountId, g.OrgElementId, o.ConnectionStringName, a.IsActive INTO v_toId, v_toOrg, v_toCon, v_toActive
+  FROM g_globalAccount g LEFT JOIN g_OrgElement o ON o.OrgElementId = g.OrgElementId LEFT JOIN b_Account a ON a.AccountId = g.AccountId
+  WHERE g.AccountNumberForDisplay = p_toAccountNumber;
   SET error = CASE WHEN v_fromId IS NULL THEN 'From account not found.'
                    WHEN v_toId IS NULL THEN 'To account not found.'
+                   WHEN NOT v_fromActive THEN 'From account is inactive.'
+                   WHEN NOT v_toActive THEN 'To account is inactive.'
                    WHEN p_fromAccountNumber = p_toAccountNumber THEN 'From and to accounts are the same.'
                    WHEN NOT p_amount > 0 THEN 'Amount must be more than zero.'
                    WHEN p_amount > v_balance THEN 'Insufficient balance.' ELSE '' END;
@@ -211,15 +216,16 @@ BEGIN
 END$$
 
 -- Opens an FD (or, with an instalment frequency, an RD) paid from the client's transfer account; gives its number or why not.
+-- It matures the period on, counted in the scheme's unit (days, months or years).
 CREATE OR REPLACE PROCEDURE pr_d_OpenDepositAccount(IN p_isFd TINYINT, IN p_schemeid INT, IN p_clientid INT, IN p_depositperiod INT,
   IN p_trfaccountnumber VARCHAR(30), IN p_amount DECIMAL(18,2), IN p_Instfrequency INT, OUT p_out_accountnumber VARCHAR(100))
 BEGIN
   DECLARE v_rate DECIMAL(7,4);
-  DECLARE v_fits TINYINT;
+  DECLARE v_fits, v_unit TINYINT;
   DECLARE v_accountId, v_orgId, v_id INT;
   DECLARE v_balance DECIMAL(18,2);
-  SELECT InterestRate, p_amount BETWEEN MinAmount AND MaxAmount AND p_depositperiod BETWEEN MinPeriod AND MaxPeriod
-  INTO v_rate, v_fits FROM d_DepositScheme WHERE DepositSchemeId = p_schemeid AND IsFD = p_isFd;
+  SELECT InterestRate, p_amount BETWEEN MinAmount AND MaxAmount AND p_depositperiod BETWEEN MinPeriod AND MaxPeriod, PeriodUnit
+  INTO v_rate, v_fits, v_unit FROM d_DepositScheme WHERE DepositSchemeId = p_schemeid AND IsFD = p_isFd;
   SELECT g.AccountId, g.OrgElementId, a.Balance INTO v_accountId, v_orgId, v_balance
   FROM g_globalAccount g JOIN b_Account a ON a.AccountId = g.AccountId
   WHERE g.AccountNumberForDisplay = p_trfaccountnumber AND g.GlobalClientId = p_clientid;
@@ -231,8 +237,9 @@ BEGIN
   IF p_out_accountnumber IS NULL THEN
     INSERT INTO d_DepositAccount (DepositSchemeId, ClientId, Amount, InstallmentFrequency, Period, OpenDate, MaturityDate,
       InterestRate, TransferAccountNumber)
-    VALUES (p_schemeid, p_clientid, p_amount, p_Instfrequency, p_depositperiod, NOW(), NOW() + INTERVAL p_depositperiod MONTH,
-      v_rate, p_trfaccountnumber);
+    VALUES (p_schemeid, p_clientid, p_amount, p_Instfrequency, p_depositperiod, NOW(), CASE v_unit
+      WHEN 1 THEN NOW() + INTERVAL p_depositperiod DAY WHEN 3 THEN NOW() + INTERVAL p_depositperiod YEAR
+      ELSE NOW() + INTERVAL p_depositperiod MONTH END, v_rate, p_trfaccountnumber);
     SET v_id = LAST_INSERT_ID();
     SET p_out_accountnumber = CONCAT(IF(p_isFd, 'FD', 'RD'), LPAD(v_id, 8, '0'));
     UPDATE d_DepositAccount SET AccountNumber = p_out_accountnumber WHERE AccountId = v_id;
