@@ -31,7 +31,7 @@ BEGIN
   SET error = '';
   SET pf = IF(p_PrinRepayFreq > 0, p_PrinRepayFreq, 1);
   SET f = IF(p_method IN (1033, 1036) AND p_IntRepayFreq > 0, p_IntRepayFreq, pf);
-  SET mon = CASE p_periodUnit WHEN 1 THEN p_period * 12e0 / 365 WHEN 3 THEN p_period * 12e0 ELSE p_period * 1e0 END;
+  SET mon = fn_PeriodInMonths(p_period, p_periodUnit);
   SET n = IF(p_noOfInstl > 0, p_noOfInstl, FLOOR(mon / pf));
   -- each series' base date, its offset in periods and its place in months from the disbursement
   SET op = IF(p_firstInstDate > p_disbDate, 0, 1), bp = IF(op = 0, p_firstInstDate, p_disbDate);
@@ -105,7 +105,7 @@ CREATE OR REPLACE PROCEDURE pr_b_RdFdReadyRecknor_V3(IN p_accountTypeCode VARCHA
   IN p_PaymentFrequency INT, IN p_CompoundingFrequency INT, OUT p_out_InterestAmount DECIMAL(18,2),
   OUT p_out_MaturityAmount DECIMAL(18,2), OUT error VARCHAR(500))
 BEGIN
-  DECLARE m DOUBLE DEFAULT CASE p_PeriodUnit WHEN 1 THEN p_Period * 12e0 / 365 WHEN 3 THEN p_Period * 12 ELSE p_Period END;
+  DECLARE m DOUBLE DEFAULT fn_PeriodInMonths(p_Period, p_PeriodUnit);
   DECLARE c INT DEFAULT IF(p_CompoundingFrequency > 0, p_CompoundingFrequency, IF(p_PaymentFrequency > 0, p_PaymentFrequency, 3));
   DECLARE q DOUBLE DEFAULT POW(1 + p_InterestRate / 400, 1e0 / 3);
   SET error = '';
@@ -131,9 +131,8 @@ BEGIN
          MinAmount, MaxAmount, MinPeriod, MaxPeriod, PeriodUnit
   FROM d_DepositScheme
   WHERE IsFD = p_isFd AND p_DepositAmount BETWEEN MinAmount AND MaxAmount
-    AND CASE p_PeriodUnit WHEN 1 THEN p_DepositPeriod * 12 / 365 WHEN 3 THEN p_DepositPeriod * 12 ELSE p_DepositPeriod END
-        BETWEEN CASE PeriodUnit WHEN 1 THEN MinPeriod * 12 / 365 WHEN 3 THEN MinPeriod * 12 ELSE MinPeriod END
-            AND CASE PeriodUnit WHEN 1 THEN MaxPeriod * 12 / 365 WHEN 3 THEN MaxPeriod * 12 ELSE MaxPeriod END
+    AND fn_PeriodInMonths(p_DepositPeriod, p_PeriodUnit)
+        BETWEEN fn_PeriodInMonths(MinPeriod, PeriodUnit) AND fn_PeriodInMonths(MaxPeriod, PeriodUnit)
   ORDER BY DepositSchemeId;
 END$$
 
@@ -142,8 +141,7 @@ CREATE OR REPLACE PROCEDURE Pr_x_GenerateFDSchedule(IN p_calculationMethod INT, 
   IN p_amount DECIMAL(18,2), IN p_interestRate DOUBLE, IN p_effectiveDate DATE, IN p_transferFrequency INT,
   IN p_paymentFrequency INT, IN p_showRecord INT, OUT p_Out_InterestAmount DECIMAL(18,2), OUT error VARCHAR(500))
 BEGIN
-  DECLARE maturity DATE DEFAULT CASE p_periodType WHEN 1 THEN p_effectiveDate + INTERVAL p_period DAY
-    WHEN 3 THEN p_effectiveDate + INTERVAL p_period YEAR ELSE p_effectiveDate + INTERVAL p_period MONTH END;
+  DECLARE maturity DATE DEFAULT fn_AddPeriod(p_effectiveDate, p_period, p_periodType);
   DECLARE f INT DEFAULT IF(p_paymentFrequency > 0, p_paymentFrequency, p_transferFrequency);
   DECLARE k INT DEFAULT 0;
   DECLARE d1 DATE DEFAULT p_effectiveDate;

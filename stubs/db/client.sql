@@ -237,9 +237,8 @@ BEGIN
   IF p_out_accountnumber IS NULL THEN
     INSERT INTO d_DepositAccount (DepositSchemeId, ClientId, Amount, InstallmentFrequency, Period, OpenDate, MaturityDate,
       InterestRate, TransferAccountNumber)
-    VALUES (p_schemeid, p_clientid, p_amount, p_Instfrequency, p_depositperiod, NOW(), CASE v_unit
-      WHEN 1 THEN NOW() + INTERVAL p_depositperiod DAY WHEN 3 THEN NOW() + INTERVAL p_depositperiod YEAR
-      ELSE NOW() + INTERVAL p_depositperiod MONTH END, v_rate, p_trfaccountnumber);
+    VALUES (p_schemeid, p_clientid, p_amount, p_Instfrequency, p_depositperiod, NOW(), fn_AddPeriod(NOW(), p_depositperiod, v_unit),
+      v_rate, p_trfaccountnumber);
     SET v_id = LAST_INSERT_ID();
     SET p_out_accountnumber = CONCAT(IF(p_isFd, 'FD', 'RD'), LPAD(v_id, 8, '0'));
     UPDATE d_DepositAccount SET AccountNumber = p_out_accountnumber WHERE AccountId = v_id;

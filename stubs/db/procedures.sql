@@ -10,4 +10,12 @@ BEGIN
   SELECT ConnectionStringName FROM g_OrgElement WHERE OrgElementId = p_orgElementId;
 END$$
 
+-- A period in units (1 = days, 2 = months, 3 = years) counted in months, a day being 12/365 of a month.
+CREATE OR REPLACE FUNCTION fn_PeriodInMonths(p DOUBLE, unit INT) RETURNS DOUBLE DETERMINISTIC
+  RETURN CASE unit WHEN 1 THEN p * 12 / 365 WHEN 3 THEN p * 12 ELSE p END$$
+
+-- The date a period in units (1 = days, 2 = months, 3 = years) after d.
+CREATE OR REPLACE FUNCTION fn_AddPeriod(d DATETIME, p INT, unit INT) RETURNS DATETIME DETERMINISTIC
+  RETURN CASE unit WHEN 1 THEN d + INTERVAL p DAY WHEN 3 THEN d + INTERVAL p YEAR ELSE d + INTERVAL p MONTH END$$
+
 DELIMITER ;
