@@ -115,6 +115,11 @@ Public Class CalculatorTests
         Assert.Equal({250D, 256.25D, 262.66D, 269.22D}, compound.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("InterestAmount"))))
         Assert.Equal("0.00 0.00 0.00 1038.13", String.Join(" ", compound.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("PayoutAmount")).ToString("0.00"))))
         Assert.Equal(1038.13D, CDec(compound.Tables(1).Rows(0)("TotalInterestAmount")))
+        ' from a month end: the payouts fall on the month ends, and every period is a whole month, 100,000 at 8% = 666.67
+        Dim monthEnds = New Request().GetFDPayMentSchedule(0, 2, 12, 100000, 8, New Date(2026, 1, 31), 0, 1)
+        Assert.Equal({28, 31, 30, 31}, monthEnds.Tables(0).Rows.Cast(Of DataRow)().Take(4).Select(Function(r) CDate(r("ToDate")).Day))
+        Assert.True(monthEnds.Tables(0).Rows.Cast(Of DataRow)().All(Function(r) CDec(r("InterestAmount")) = 666.67D))
+        Assert.Equal(8000.04D, CDec(monthEnds.Tables(1).Rows(0)("TotalInterestAmount")))
     End Sub
 
 End Class

@@ -136,7 +136,8 @@ BEGIN
   ORDER BY DepositSchemeId;
 END$$
 
--- FD payment schedule: one row per interest period from the effective date to maturity, then the total.
+-- FD payment schedule: one row per interest period from the effective date to maturity, then the total; interest
+-- runs for the months between the period's dates' places in the schedule.
 CREATE OR REPLACE PROCEDURE Pr_x_GenerateFDSchedule(IN p_calculationMethod INT, IN p_periodType INT, IN p_period INT,
   IN p_amount DECIMAL(18,2), IN p_interestRate DOUBLE, IN p_effectiveDate DATE, IN p_transferFrequency INT,
   IN p_paymentFrequency INT, IN p_showRecord INT, OUT p_Out_InterestAmount DECIMAL(18,2), OUT error VARCHAR(500))
@@ -155,8 +156,8 @@ BEGIN
   WHILE d1 < maturity DO
     SET k = k + 1;
     SET d2 = IF(f > 0, LEAST(p_effectiveDate + INTERVAL k * f MONTH, maturity), maturity);
-    SET intr = ROUND(bal * p_interestRate * (TIMESTAMPDIFF(MONTH, d1, d2)
-             + DATEDIFF(d2, d1 + INTERVAL TIMESTAMPDIFF(MONTH, d1, d2) MONTH) * 12e0 / 365) / 1200, 2);
+    SET intr = ROUND(bal * p_interestRate
+             * (fn_MonthsBetween(p_effectiveDate, d2) - fn_MonthsBetween(p_effectiveDate, d1)) / 1200, 2);
     SET total = total + intr;
     INSERT INTO t_FDSchedule VALUES (k, d1, d2, DATEDIFF(d2, d1), bal, intr, total,
       IF(p_calculationMethod > 0, IF(d2 = maturity, total, 0), intr));
