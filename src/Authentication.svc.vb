@@ -188,7 +188,7 @@ Public Class Authentication
                                 drConnectionStrings("HostConnectionString") = AppGlobal.GetConnectionString(drow("OrgElementId").ToString())
                             End If
                         End If
-                    Else
+                    ElseIf OrgElementId = drow("OrgElementId") Then
                         strAccountIdList = strAccountIdList & drow("accountId").ToString() & ","
                         If drow("IsHostAccount") = True Then
                             drConnectionStrings("HostAccountId") = drow("accountId").ToString()
@@ -308,7 +308,7 @@ Public Class Authentication
                 Return False
             End If
 
-            UpdatePassword(newPassword, newLoginDetailId, isTransaction, errorStr)
+            UpdatePassword(newPassword, newLoginDetailId, isTransaction, errorString)
             If Not String.IsNullOrEmpty(errorString) Then
                 errorStr = errorString
                 Return False
@@ -440,7 +440,7 @@ Public Class Authentication
         Dim SmtpPortNumber As Integer
         dsTemp = getEmailConfig()
 
-        If dsTemp.Tables.Count <= 0 Or dsTemp.Tables(0).Rows.Count <= 0 Then
+        If dsTemp Is Nothing OrElse dsTemp.Tables.Count <= 0 OrElse dsTemp.Tables(0).Rows.Count <= 0 Then
             oustr = "Please Check Email Configuration "
             Return oustr
         Else
@@ -527,6 +527,8 @@ Public Class Authentication
                             sc.Host = SmtpHost
                             sc.EnableSsl = EnableSsl
                             sc.Send(mm)
+                            mm.Dispose()
+                            sc.Dispose()
                         End If
                         'Send SMS
                         If (LOGINDETAILS_MEDIA = 1) Or (LOGINDETAILS_MEDIA = 3) Then
@@ -648,6 +650,7 @@ Public Class Authentication
             End If
             Return status
         Catch ex As Exception
+            Throw New ApplicationException(ex.Message)
         End Try
     End Function
 
@@ -789,7 +792,7 @@ Public Class Authentication
                 Return False
             End If
 
-            UpdatePassword(newPassword, newLoginDetailId, isTransaction, errorStr, dbTransaction)
+            UpdatePassword(newPassword, newLoginDetailId, isTransaction, errorString, dbTransaction)
             If Not String.IsNullOrEmpty(errorString) Then
                 errorStr = errorString
                 Return False
@@ -1082,6 +1085,9 @@ Public Class Authentication
             Return "Email Send SuccessFully"
         Catch ex As Exception
             Return "Email Send Failure."
+        Finally
+            mm.Dispose()
+            sc.Dispose()
         End Try
 
     End Function

@@ -69,14 +69,15 @@ Public Class AuthenticationTests
     Public Sub GetHdAccountsAndMenus_gives_the_active_accounts_their_menus_and_refuses_a_login_without_one()
         Db.Exec("REPLACE INTO g_AccountHead (AccountHeadId, HeadName, AccountTypeCode, currencyid) VALUES (1001, 'au Savings', 1, 1), (1002, 'au Loan', 81, 1)")
         Db.Exec("REPLACE INTO b_Account (AccountId, AccountNumberForDisplay, AccountHeadId, orgelementid, GlobalClientId, Balance, IsActive) VALUES " &
-                "(1001, 'AU-1001', 1001, 1, 1002, 500, 1), (1002, 'AU-1002', 1002, 1, 1002, 0, 1), (1003, 'AU-1003', 1001, 1, 1002, 0, 0)")
+                "(1001, 'AU-1001', 1001, 1, 1002, 500, 1), (1002, 'AU-1002', 1002, 1, 1002, 0, 1), (1003, 'AU-1003', 1001, 1, 1002, 0, 0), (1004, 'AU-1004', 1001, 2, 1002, 70, 1)")
         NewLogin(1002, "au1002", "Secret11", "Tran1111")
-        Db.Exec("INSERT INTO hd_LoginAccount (LoginId, AccountId, OrgElementId, IsHostAccount) VALUES (1002, 1001, 1, 1), (1002, 1002, 1, 0), (1002, 1003, 1, 0)")
+        Db.Exec("INSERT INTO hd_LoginAccount (LoginId, AccountId, OrgElementId, IsHostAccount) VALUES (1002, 1001, 1, 1), (1002, 1002, 1, 0), (1002, 1003, 1, 0), (1002, 1004, 2, 0)")
 
         Dim ds = New Authentication().GetHdAccountsAndMenus(1002)
         Assert.Equal("1001", ds.Tables("host").Rows(0)("HostAccountId"))
         Assert.Equal("1", ds.Tables("host").Rows(0)("HostAccountTypeCode"))
-        Assert.Equal({1001, 1002}, ds.Tables("Account").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("AccountId"))))
+        ' each account once, under its own org element (single-DB mode)
+        Assert.Equal({1001, 1002, 1004}, ds.Tables("Account").Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("AccountId"))))
         Assert.Equal(500D, CDec(ds.Tables("Account").Rows(0)("Balance")))
         Dim menus = ds.Tables("Menu").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("MenuName"))).ToList()
         Assert.Contains("Account Summary", menus)
