@@ -39,7 +39,7 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
                 ErrorMsg = "04"
                 Return ErrorMsg
             End If
-            If TrfAccNo.ToString = String.Empty OrElse TrfAccNo.ToString = 0 Then
+            If String.IsNullOrEmpty(TrfAccNo) OrElse TrfAccNo = "0" Then
                 ErrorMsg = "05"
                 Return ErrorMsg
             End If
@@ -127,7 +127,7 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
                 Return ErrorMsg
             End If
 
-            If TrfAccNo.ToString = String.Empty OrElse TrfAccNo.ToString = 0 Then
+            If String.IsNullOrEmpty(TrfAccNo) OrElse TrfAccNo = "0" Then
                 ErrorMsg = "05"
                 Return ErrorMsg
             End If
@@ -234,9 +234,9 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
                 JSONString.Append("{")
                 For j As Integer = 0 To table.Columns.Count - 1
                     If j < table.Columns.Count - 1 Then
-                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + table.Rows(i)(j).ToString() + """,")
+                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + JsonText(table.Rows(i)(j).ToString()) + """,")
                     ElseIf j = table.Columns.Count - 1 Then
-                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + table.Rows(i)(j).ToString() + """")
+                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + JsonText(table.Rows(i)(j).ToString()) + """")
                     End If
                 Next
                 If i = table.Rows.Count - 1 Then
@@ -248,6 +248,10 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
             JSONString.Append("]")
         End If
         Return JSONString.ToString()
+    End Function
+
+    Private Shared Function JsonText(ByVal value As String) As String
+        Return value.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
     End Function
 
 #Region "LoanRequestApplication"

@@ -88,6 +88,9 @@ Public Class FundTransfer : Implements MelleLio.WsHelpDesk.IFundTransfer
             Throw ex
         Finally
             options = Nothing
+            If dbFromAc IsNot Nothing Then dbFromAc.Dispose()
+            If dbToAc IsNot Nothing Then dbToAc.Dispose()
+            If dbHO IsNot Nothing Then dbHO.Dispose()
             dbFromAc = Nothing
             dbToAc = Nothing
             dbHO = Nothing

@@ -64,9 +64,22 @@ Public Class ClientTests
         Assert.Equal("asha2001@example.com", address("Email"))
     End Sub
 
+    Private Shared Function ServerConnections() As Integer
+        Return CInt(Db.Scalar("SELECT VARIABLE_VALUE FROM information_schema.GLOBAL_STATUS WHERE VARIABLE_NAME = 'THREADS_CONNECTED'"))
+    End Function
+
     <Fact>
     Public Sub Transfer_moves_the_amount_and_posts_both_legs()
+        MySqlConnector.MySqlConnection.ClearAllPools()
+        Dim connections = ServerConnections()
         Dim tranId = New FundTransfer().Transfer("CL2001", "CL2002", 250.5D, "Rent <May> & fees")
+        ' the transfer closes its connection, so clearing the pools leaves the server as many connections as before
+        MySqlConnector.MySqlConnection.ClearAllPools()
+        For i = 1 To 50
+            If ServerConnections() <= connections Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(connections, ServerConnections())
         Assert.Equal(4749.5D, Balance(2001))
         Assert.Equal(1250.5D, Balance(2002))
         Assert.Equal(2001, CInt(Db.Scalar("SELECT AccountId FROM b_Transaction WHERE TransactionId = @p0 AND Debit = 250.5", tranId)))
@@ -105,6 +118,9 @@ Public Class ClientTests
         Assert.Equal("99", New FDAccountOpening().GetMessage(2999, 2001, 5000D, 12, "2003"))
         Assert.Equal("02", New FDAccountOpening().GetMessage(51, 0, 5000D, 12, "2003"))
         Assert.Equal("03", New FDAccountOpening().GetMessage(51, 2001, 0D, 12, "2003"))
+        Assert.Equal("05", New FDAccountOpening().GetMessage(51, 2001, 5000D, 12, Nothing))
+        Assert.StartsWith("FD", New FDAccountOpening().GetMessage(51, 2001, 1000D, 12, "CL2001"))
+        Assert.Equal(4000D, Balance(2001))
         ' scheme 4003 counts its period in days
         number = New FDAccountOpening().GetMessage(4003, 2001, 5000D, 90, "2003")
         Assert.Equal(90, CInt(Db.Scalar("SELECT DATEDIFF(MaturityDate, OpenDate) FROM d_DepositAccount WHERE AccountNumber = @p0", number)))
@@ -117,6 +133,9 @@ Public Class ClientTests
         Assert.Equal(19500D, Balance(2003))
         Assert.Equal("Invalid deposit scheme", New FDAccountOpening().GetRdDetails(51, 2001, 500D, 24, 1, "2003"))
         Assert.Equal("06", New FDAccountOpening().GetRdDetails(52, 2001, 500D, 24, 0, "2003"))
+        Assert.Equal("05", New FDAccountOpening().GetRdDetails(52, 2001, 500D, 24, 1, Nothing))
+        Assert.StartsWith("RD", New FDAccountOpening().GetRdDetails(52, 2001, 500D, 24, 1, "CL2001"))
+        Assert.Equal(4500D, Balance(2001))
     End Sub
 
     <Fact>
