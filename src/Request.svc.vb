@@ -514,6 +514,7 @@ Public Class Request
                     adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
                     adOptions.StoredProcedureParamList = paramList
+                    adOptions.Transaction = transaction
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
@@ -569,6 +570,7 @@ Public Class Request
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
 
                     adOptions.StoredProcedureParamList = paramList
+                    adOptions.Transaction = transaction
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
@@ -653,6 +655,7 @@ Public Class Request
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
 
                     adOptions.StoredProcedureParamList = paramList
+                    adOptions.Transaction = transaction
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
@@ -704,7 +707,7 @@ Public Class Request
                 ' Execute the method       
                 paramList.Add("@LCAmendmentId", LCAmendmentId)
                 If Not String.IsNullOrEmpty(id) Then paramList.Add("@LCApplicationId", id) Else paramList.Add("@LCApplicationId", Lid)
-                If Not String.IsNullOrEmpty(uxLCExpiryDateNew) Then paramList.Add("@NewLCExpiryDate", uxNewExpiryDate)
+                If Not String.IsNullOrEmpty(uxNewExpiryDate) Then paramList.Add("@NewLCExpiryDate", uxNewExpiryDate)
                 If Not String.IsNullOrEmpty(uxAmendmentDate) Then paramList.Add("@LCAmendmentDate", uxAmendmentDate)
                 If Not String.IsNullOrEmpty(uxOriginalLCAmount) Then paramList.Add("@OriginalLCAmount", uxOriginalLCAmount)
                 If Not String.IsNullOrEmpty(uxIncrementLCAmount) Then paramList.Add("@IncreaseLCAmount", uxIncrementLCAmount)
@@ -723,8 +726,8 @@ Public Class Request
                 If Not String.IsNullOrEmpty(uxFeeAccountNo) Then paramList.Add("@FeeAccountNo", uxFeeAccountNo)
                 If Not String.IsNullOrEmpty(uxGoodsDescription) Then paramList.Add("@GoodsDescription", uxGoodsDescription)
 
-                If Not (uxPartShipment) Then paramList.Add("@IsPartShipments", CBool(uxPartShipment))
-                If Not (uxTransShipment) Then paramList.Add("@IsTransshipment", CBool(uxTransShipment))
+                If Not String.IsNullOrEmpty(uxPartShipment) Then paramList.Add("@IsPartShipments", CBool(uxPartShipment))
+                If Not String.IsNullOrEmpty(uxTransShipment) Then paramList.Add("@IsTransshipment", CBool(uxTransShipment))
 
                 paramList.Add("@AuthorizedBy", UserId)
                 paramList.Add("@EnteredBy", UserId)
@@ -740,10 +743,10 @@ Public Class Request
 
 
                 AdDataAccessComponent.Execute(adOptions)
-                transaction.Commit()
                 If Not String.IsNullOrEmpty(paramList("@error")) Then
                     Throw New ApplicationException(CType(paramList("@error"), String))
                 End If
+                transaction.Commit()
             Catch dbConcurrencyEx As Exception
                 If transaction.Connection IsNot Nothing Then
                     transaction.Rollback()
@@ -1131,7 +1134,7 @@ Public Class Request
 
         If Not String.IsNullOrEmpty(uxFromLastShipmentDate) Then
             paramlist.Add("@p_FromShipmentDate", Convert.ToDateTime(uxFromLastShipmentDate))
-            paramlist.Add("@p_ToShipmentDate", Convert.ToDateTime(uxToLastShipmentDate))
+            If Not String.IsNullOrEmpty(uxToLastShipmentDate) Then paramlist.Add("@p_ToShipmentDate", Convert.ToDateTime(uxToLastShipmentDate))
         End If
         If Not IsImport Is Nothing Then
             paramlist.Add("@p_IsImport", CType(IsImport, Boolean))
@@ -1161,7 +1164,7 @@ Public Class Request
 
         If Not String.IsNullOrEmpty(uxFromSgShipmentDate) Then
             paramlist.Add("@p_FromShipmentDate", Convert.ToDateTime(uxFromSgShipmentDate))
-            paramlist.Add("@p_ToShipmentDate", Convert.ToDateTime(uxToSgShipmentDate))
+            If Not String.IsNullOrEmpty(uxToSgShipmentDate) Then paramlist.Add("@p_ToShipmentDate", Convert.ToDateTime(uxToSgShipmentDate))
         End If
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
@@ -1187,11 +1190,11 @@ Public Class Request
 
         If Not String.IsNullOrEmpty(uxBgFromSanctionDate) Then
             paramlist.Add("@p_FromSanctionDate", Convert.ToDateTime(uxBgFromSanctionDate))
-            paramlist.Add("@p_ToSanctionDate", Convert.ToDateTime(uxBgToSanctionDate))
+            If Not String.IsNullOrEmpty(uxBgToSanctionDate) Then paramlist.Add("@p_ToSanctionDate", Convert.ToDateTime(uxBgToSanctionDate))
         End If
         If Not String.IsNullOrEmpty(uxBgFromExpiryDate) Then
             paramlist.Add("@p_FromExpiryDate", Convert.ToDateTime(uxBgFromExpiryDate))
-            paramlist.Add("@p_ToExpiryDate", Convert.ToDateTime(uxBgToExpiryDate))
+            If Not String.IsNullOrEmpty(uxBgToExpiryDate) Then paramlist.Add("@p_ToExpiryDate", Convert.ToDateTime(uxBgToExpiryDate))
         End If
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
@@ -1576,7 +1579,7 @@ Public Class Request
                     paramList.Add("@p_ChargeAmount", 0)
                     paramList.Add("@p_ServiceTaxAmount", 0)
                     paramList.Add("@p_Remarks", remarks)
-                    paramList.Add("@p_UserId", 1)
+                    paramList.Add("@p_UserId", loginId)
                     paramList.Add("@p_OrgElementId", orgElementId)
                     paramList.Add("@p_Out_TransactionNumber", 0)
                     paramList.Add("@p_isExclusive", False)
@@ -2006,6 +2009,7 @@ Public Class Request
             End If
 
         Catch ex As Exception
+            Throw ex
         End Try
         Return returnValue
     End Function
@@ -3106,7 +3110,7 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_b_SaveChequeBookRequest"
             AdDataAccessComponent.Execute(adOptions)
             If Not String.IsNullOrEmpty(paramList("@error")) Then
-                ErrorMsg = paramList("@error")
+                Throw New ApplicationException(paramList("@error"))
             Else
                 ErrorMsg = Convert.ToString("Cheque Book request saved successfully.")
             End If

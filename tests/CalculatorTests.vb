@@ -83,6 +83,9 @@ Public Class CalculatorTests
         Assert.Equal(New Date(2026, 3, 1), CDate(chart.Rows(1)("InstallmentDate")))
         Assert.True(chart.Rows.Cast(Of DataRow)().All(Function(r) CDec(r("Principal")) = 1000))
         Assert.Equal({0D, 0D, 330D, 0D, 0D, 240D, 0D, 0D, 150D, 0D, 0D, 60D}, chart.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("Interest"))))
+        Dim ibl = New Request().GetAmortizationChart_IBL(1033, 0, 12, 1, 3, 0, 12000, Jan1, New Date(2026, 2, 1), New Date(2026, 4, 1), 12, 2, 12).Tables(0)
+        Assert.Equal(chart.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("Interest")) & " " & CDec(r("Principal"))),
+                     ibl.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("Interest")) & " " & CDec(r("Principal"))))
         ' with no instalment count, a loan period of 1 year (unit 3) gives 12 monthly instalments
         Assert.Equal(12, New Request().GetAmortizationChart(1031, 0, 0, 1, 1, 0, 120000, Jan1, New Date(2026, 2, 1), New Date(2026, 2, 1), 1, 3, 10).Tables(0).Rows.Count)
     End Sub

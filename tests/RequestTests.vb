@@ -47,8 +47,8 @@ Public Class RequestTests
 
     <Fact>
     Public Sub R1_cheque_book_by_number_is_refused_for_an_unknown_or_ineligible_account()
-        Assert.Equal("00 | Account not found.", svc.SavingChequeRequest("3000003999", 1))
-        Assert.Equal("00 | Cheque book facility is not available for this account.", svc.SavingChequeRequest("3000003004", 1))
+        Assert.Equal("99 | Account not found.", svc.SavingChequeRequest("3000003999", 1))
+        Assert.Equal("99 | Cheque book facility is not available for this account.", svc.SavingChequeRequest("3000003004", 1))
         Assert.Equal(0L, CLng(Db.Scalar("SELECT COUNT(*) FROM hd_Request WHERE AccountId = 3004")))
     End Sub
 
@@ -129,6 +129,12 @@ Public Class RequestTests
         Dim id = svc.SaveAccountSatementRequest(3001, 1, 3001, New Date(2026, 11, 30), New Date(2026, 11, 1))
         Assert.True(id > loanId)
         Assert.Equal(0, svc.SaveAccountSatementRequest(3001, 1, 3001, New Date(2026, 11, 30), New Date(2026, 11, 1)))
+        Db.Exec("RENAME TABLE hd_RequestAccountStatement TO hd_RequestAccountStatement_away")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() svc.SaveAccountSatementRequest(3001, 1, 3001, New Date(2026, 10, 31), New Date(2026, 10, 1)))
+        Finally
+            Db.Exec("RENAME TABLE hd_RequestAccountStatement_away TO hd_RequestAccountStatement")
+        End Try
         Dim st = svc.GetAccountstatementDetails(id, 0, 0).Tables(0).Rows(0)
         Assert.Equal(New Date(2026, 11, 1), CDate(st("FromDate")))
         Assert.Equal(New Date(2026, 11, 30), CDate(st("ToDate")))

@@ -57,9 +57,9 @@ Public Class TradeFinanceTests
         Db.Exec("INSERT INTO LCAccountInfo (LCApplicationId, accountid) VALUES (@p0, @p1)", id, accountId)
     End Sub
 
-    Private Function SaveLCAmendment(amendmentId As Integer, lcId As Integer, newAmount As String) As Integer
+    Private Function SaveLCAmendment(amendmentId As Integer, lcId As Integer, newAmount As String, Optional part As String = "0", Optional trans As String = "1") As Integer
         Return svc.SaveLCAmendment(amendmentId, lcId, 0, "31/12/2027", "31/12/2027", "01/03/2026", "10,000.00", "2,500.00", "", newAmount, "",
-                                   "Shanghai", "Chennai", #2026-09-30#, "", "Ningbo", "", "Raise", "TF-P1", "TF-F1", "Cotton yarn", "0", "1", 5001, Org)
+                                   "Shanghai", "Chennai", #2026-09-30#, "", "Ningbo", "", "Raise", "TF-P1", "TF-F1", "Cotton yarn", part, trans, 5001, Org)
     End Function
 
     <Fact>
@@ -169,6 +169,10 @@ Public Class TradeFinanceTests
         Assert.Equal("Ningbo", row("NewPlaceOfLoading"))
         Assert.False(CBool(row("IsPartShipments")))
         Assert.True(CBool(row("IsTransshipment")))
+        SaveLCAmendment(id, 5141, "11,000.00", "True", "False")
+        row = svc.Load_LCAmendment(id, Org).Tables(0).Rows(0)
+        Assert.True(CBool(row("IsPartShipments")))
+        Assert.False(CBool(row("IsTransshipment")))
         Assert.Equal(1, svc.GetLCAmendment(5014, Org).Tables(0).Rows.Count)
         Dim lc = svc.Load_ByGrid(5141, Org).Tables(0).Rows(0)
         Assert.Equal("TF5141", lc("LCApplicationNo"))
