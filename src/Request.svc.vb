@@ -10,7 +10,7 @@ Public Class Request
 
     Dim ErrorMsg As String = String.Empty
 
-#Region "Declartion for Fund Transfer(IBL)"
+#Region "BG Application"
 
 
     Public Function SaveBgApplication(ByVal AccountId As Integer, ByVal ApplicantName As String, ByVal ApplicantAddress As String, ByVal LimitSanctioned As Integer, ByVal SanctionDate As Date, ByVal ExpiryDate As Date, ByVal BGNo As String, ByVal BgType As String, ByVal BgtypeSelectIndex As Integer, ByVal GuranteeAmount As Decimal, ByVal Purpose As String, ByVal BeneficiaryName As String, ByVal uxCurrencySelectedValue As String, ByVal Currency As String, ByVal UserId As Integer, ByVal Id As Integer, ByVal orgelementid As Integer, ByVal GuaranteeFromDate As Date, ByVal GuaranteeToDate As Date, ByVal ClaimFromDate As Date, ByVal ClaimToDate As Date) As Integer Implements IRequest.SaveBgApplication
@@ -148,7 +148,7 @@ Public Class Request
     End Function
 #End Region
 
-#Region "Declartion for SG/DG and LC"
+#Region "SG Application"
 
     Public Function SaveSGApplication(ByVal AccountId As Integer, ByVal Id As Integer, ByVal uxRBIsCollectionBillNo As String, ByVal uxRBIsLetterOfCredit As String, ByVal uxRBIsOtherRefNo As String, ByVal uxApplicantName As String, ByVal uxApplicantAddress As String, ByVal uxApplicantAccNo As String, ByVal uxCustomerRefNo As String, ByVal uxApplicantContactNo As String, ByVal uxShipperName As String, ByVal uxConsigneeName As String, ByVal uxConsigneeAddress As String, ByVal uxBillOfLadingNo As String, ByVal uxVesselName As String, ByVal uxVoyageFlightNo As String, ByVal uxShipmentDate As Date, ByVal uxShippingCompanyName As String, ByVal uxGoodsDescription As String, ByVal uxGoodsQty As Integer, ByVal uxGoodsAmount As Decimal, ByVal uxGoodsCurrencySelectedValue As String, ByVal uxPlaceOfLoading As String, ByVal uxPlaceOfDischarge As String, ByVal uxTXTIsCollectionBillNo As String, ByVal uxTXTIsLetterOfCredit As String, ByVal uxTXTIsOtherRefNo As String, ByVal UserId As Integer, ByVal orgelementid As Integer) As Integer Implements IRequest.SaveSGApplication
         Dim adOptions As New AdDataAccessOptions
@@ -282,7 +282,7 @@ Public Class Request
 
 #End Region
 
-#Region "Bank of Ho"
+#Region "LC, SG and BG Details and Submission"
 
     Public Function Load_LcDetails(ByVal LCId As String, ByVal orgelementid As Integer) As System.Data.DataSet Implements IRequest.Load_LcDetails
         Dim adOptions As New AdDataAccessOptions
@@ -478,7 +478,7 @@ Public Class Request
 
 #End Region
 
-#Region "Save Bank of Ho "
+#Region "LC, SG and BG Bank Messages"
 
     Public Function saveLCBankMessage(ByVal id As Integer, ByVal uxIsAccepted As Boolean, ByVal uxRemarks As String, ByVal UserId As Integer, ByVal uxSystemId As String, ByVal orgelementid As Integer) As Integer Implements IRequest.saveLCBankMessage
 
@@ -978,7 +978,7 @@ Public Class Request
 
 #End Region
 
-#Region "BG Amendmnt"
+#Region "BG Amendment"
 
     Public Function Save_BGAmendment(ByVal Id As Integer, ByVal bgid As String, ByVal uxNewApplicantName As String, ByVal uxNewApplicantAddress As String, ByVal uxNewBeneficiaryName As String, ByVal uxGuranteeAmount As Decimal, ByVal uxIncrementBGAmount As String, ByVal uxDecreaseBGAmount As String, ByVal uxNewBGAmounthdn As String, ByVal uxAmendmentCharges As Decimal, ByVal uxNewExpiryDate As Date, ByVal UserId As Integer, ByVal orgelementid As Integer) As Integer Implements IRequest.Save_BGAmendment
         Dim adOptions As New AdDataAccessOptions
@@ -1255,7 +1255,7 @@ Public Class Request
 #End Region
 
 
-#Region "Illitimate Coding"
+#Region "LC, SG and BG History and Inquiry Details, LC Amendment Request"
 
     Public Function Load_LcHistoryDeatils(ByVal LCID As String, ByVal orgelementid As Integer) As System.Data.DataSet Implements IRequest.Load_LcHistoryDeatils
         Dim dsReq As New DataSet
@@ -2269,7 +2269,7 @@ Public Class Request
 
 #End Region
 
-#Region "Privates functions "
+#Region "Private Functions"
 
     Private Function IsRequestNotExist(ByVal query As String) As Boolean
         Dim adOptions As New AdDataAccessOptions
@@ -2312,7 +2312,7 @@ Public Class Request
 
 #End Region
 
-#Region "FD Recknor"
+#Region "FD Payment Schedule and Deposit Scheme"
 
 
 
@@ -3207,7 +3207,7 @@ Public Class Request
 #End Region
 
 
-#Region "Save Loan request"
+#Region "Save Deposit Request"
     Public Function SaveDepositeRequest(ByVal LoginId As Integer, ByVal orgElementId As Integer, ByVal DepositeTypeId As Integer, ByVal CurrencyTypeId As Integer, ByVal AccStatementFrequencyId As Integer, ByVal IsChequeBookRequired As Int16, ByVal Remarks As String, ByVal DepositAmount As Decimal, ByVal PeriodInMonths As Integer, ByVal LinkCheckingAccountid As Integer, ByVal ExpiryDate As DateTime, ByVal AccountID As Integer) As Integer Implements IRequest.SaveDepositeRequest
         Dim adoptions As New AdDataAccessOptions
         Dim result As DataSet = CheckCustomerForDepositeAccApp(LoginId, DepositeTypeId, Nothing)    'Check if any saved request is there with Loan pending against same customer for same facility
@@ -3314,7 +3314,7 @@ Public Class Request
 
 #End Region
 
-#Region "Get History of LC Amendment Request Details"
+#Region "Request Status and Type"
     Private Enum eRequestStatus
         Loan_Application_Pending = 101
         ChequeBookIssuePending = 201
