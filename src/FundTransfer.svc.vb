@@ -13,7 +13,6 @@ Public Class FundTransfer : Implements MelleLio.WsHelpDesk.IFundTransfer
         Dim ToAccConKey As String = "key_to_ac_branch"
         Dim HoConKey As String = "key_ho_branch"
         Dim options As AdDataAccessOptions
-        Dim ds As DataSet
         Dim fromAcTranId As Integer
         Dim dbFromAc As DbConnection, dbToAc As DbConnection, dbHO As DbConnection
 

@@ -65,8 +65,6 @@ Public Class Request
             Dim _ConnectionString As String = ""
 
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdDataAccessComponent.Execute(adOptions)
@@ -87,9 +85,7 @@ Public Class Request
 
             ConnectionString = AppGlobal.GetConnectionString(orgelementid)
             paramList.Add("@p_AccountId", AccountId)
-            Dim con As New AdConnectionInfo(ConnectionString)
             adOptions.StoredProcedureParamList = paramList
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(ConnectionString)
             adOptions.StoredProcedureName = "Pr_SB_HD_GetBGApplication"
@@ -110,8 +106,6 @@ Public Class Request
             paramList.Add("@p_BGApplicationId", id)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            AdOption.ConnectionInfo = con
             AdOption.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdOption.StoredProcedureParamList = paramList
             AdOption.StoredProcedureName = "Pr_HD_GetBgApplicationByID"
@@ -132,8 +126,6 @@ Public Class Request
             Dim _ConnectionString As String = ""
 
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            AdOption.ConnectionInfo = con
 
             AdOption.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdOption.StoredProcedureParamList = paramList
@@ -204,8 +196,6 @@ Public Class Request
             End If
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureParamList = paramList
@@ -223,8 +213,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             paramList.Add("@p_AccountId", AccountId)
@@ -244,8 +232,6 @@ Public Class Request
             ParamList.Add("@p_SGApplicationId", sgid)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            AdOptions.ConnectionInfo = con
             AdOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdOptions.StoredProcedureName = "Pr_HD_GetSGApplicationDetails"
             AdOptions.StoredProcedureParamList = ParamList
@@ -265,8 +251,6 @@ Public Class Request
             Dim _ConnectionString As String = ""
 
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            AdOption.ConnectionInfo = con
 
             AdOption.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdOption.StoredProcedureParamList = paramList
@@ -294,8 +278,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_Load_LcDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             Return AdDataAccessComponent.Execute(adOptions)
         Catch ex As Exception
@@ -320,8 +302,6 @@ Public Class Request
                 adOptions.StoredProcedureName = "pr_hd_saveLCSubmission"
                 Dim _ConnectionString As String = ""
                 _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-                Dim con As New AdConnectionInfo(_ConnectionString)
-                adOptions.ConnectionInfo = con
 
                 adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                 AdDataAccessComponent.Execute(adOptions)
@@ -350,8 +330,6 @@ Public Class Request
                 adOptions.StoredProcedureName = "pr_hd_saveLCSubmission"
                 Dim _ConnectionString As String = ""
                 _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-                Dim con As New AdConnectionInfo(_ConnectionString)
-                adOptions.ConnectionInfo = con
 
                 adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                 AdDataAccessComponent.Execute(adOptions)
@@ -377,8 +355,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_Load_SGDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             Return AdDataAccessComponent.Execute(adOptions)
@@ -395,8 +371,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_Get_LcGridCount"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
 
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
@@ -408,8 +382,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_Get_SgGridCount"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
 
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
@@ -421,8 +393,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_GetBgGridCount"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
 
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
@@ -437,8 +407,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_Load_BGDetails"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         Return AdDataAccessComponent.Execute(adOptions)
     End Function
@@ -459,8 +427,6 @@ Public Class Request
                 adOptions.StoredProcedureName = "pr_hd_saveLCSubmission"
                 Dim _ConnectionString As String = ""
                 _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-                Dim con As New AdConnectionInfo(_ConnectionString)
-                adOptions.ConnectionInfo = con
 
                 adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                 AdDataAccessComponent.Execute(adOptions)
@@ -489,8 +455,6 @@ Public Class Request
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
         Dim db As New Database(_ConnectionString)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
 
         Dim intReturnValue As Integer
@@ -509,8 +473,6 @@ Public Class Request
                     paramList.Add("@Remarks", uxRemarks)
                     paramList.Add("@LCHistoryDate", Now)
                     paramList.Add("@UserId", UserId)
-                    con = New AdConnectionInfo(_ConnectionString)
-                    adOptions.ConnectionInfo = con
                     adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
                     adOptions.StoredProcedureParamList = paramList
@@ -563,8 +525,6 @@ Public Class Request
                     paramList.Add("@LCHistoryDate", Now)
                     paramList.Add("@UserId", UserId)
 
-                    Dim con As New AdConnectionInfo(_ConnectionString)
-                    adOptions.ConnectionInfo = con
 
                     adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
@@ -598,9 +558,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_GetSgMessage_GridCount"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim db As New Database(_ConnectionString)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
 
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
@@ -613,9 +570,6 @@ Public Class Request
         adOptions.StoredProcedureName = "pr_hd_GetBgMessage_GridCount"
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim db As New Database(_ConnectionString)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
 
         adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
@@ -648,8 +602,6 @@ Public Class Request
                     paramList.Add("@LCHistoryDate", Now)
                     paramList.Add("@UserId", UserId)
 
-                    Dim con As New AdConnectionInfo(_ConnectionString)
-                    adOptions.ConnectionInfo = con
 
                     adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                     adOptions.StoredProcedureName = "pr_hd_saveLCBankMessage"
@@ -692,7 +644,6 @@ Public Class Request
         Dim db As Database = New Database(_ConnectionString)
 
 
-        Dim con As AdConnectionInfo
 
         Dim intReturnValue As Integer = 0
 
@@ -732,8 +683,6 @@ Public Class Request
                 paramList.Add("@AuthorizedBy", UserId)
                 paramList.Add("@EnteredBy", UserId)
                 paramList.Add("@error", String.Empty)
-                con = New AdConnectionInfo(_ConnectionString)
-                adOptions.ConnectionInfo = con
 
                 adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
                 adOptions.StoredProcedureName = "pr_hd_saveLCAmendment"
@@ -766,15 +715,13 @@ Public Class Request
 
         Dim retrunValue As Integer = 0
 
-        Dim con As New AdConnectionInfo
         Dim paramList As New Dictionary(Of String, Object)
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
         Try
             paramList.Add("@Systemid", SystemID)
             paramList.Add("@id", id)
-            con = New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
+            adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "pr_hd_DeleteLcAmendment"
             adOptions.StoredProcedureParamList = paramList
             AdDataAccessComponent.Execute(adOptions)
@@ -791,8 +738,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             paramList.Add("@p_Account_Id", AccountId)
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_SB_HD_GetLCAmendment"
@@ -810,8 +755,6 @@ Public Class Request
             Dim param As New Dictionary(Of String, Object)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "pr_hd_LoadLCAmendment"
@@ -830,8 +773,6 @@ Public Class Request
             Dim param As New Dictionary(Of String, Object)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "pr_hd_LoadByGridLCAmendment"
@@ -868,8 +809,6 @@ Public Class Request
             End If
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "pr_hd_saveSGAmendment"
@@ -889,8 +828,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             paramList.Add("@p_Account_Id", AccountId)
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
@@ -912,8 +849,6 @@ Public Class Request
             paramlist.Add("@p_SGAmendmentId", selectid)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_GetSGAmendmentDetails"
@@ -938,8 +873,6 @@ Public Class Request
             paramlist.Add("@p_SGApplicationId", SGApplicationId)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_SGAmendment_Delete"
@@ -961,8 +894,6 @@ Public Class Request
             Dim _ConnectionString As String = ""
 
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_GetSGApplicationDetails"
             adOptions.StoredProcedureParamList = paramList
@@ -1013,8 +944,6 @@ Public Class Request
             adOptions.StoredProcedureParamList = paramList
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             AdDataAccessComponent.Execute(adOptions)
@@ -1034,8 +963,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             paramList.Add("@p_Account_Id", AccountId)
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_SB_HD_GetBGAmendment"
@@ -1057,8 +984,6 @@ Public Class Request
             paramList.Add("@p_BGAmendmentID", id)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_GetBgAmendmentByID"
@@ -1080,8 +1005,6 @@ Public Class Request
             paramList.Add("@p_BGApplicationId", bgid)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_GetBgApplicationByID"
@@ -1103,8 +1026,6 @@ Public Class Request
             paramList.Add("@p_BGApplicationId", BGApplicationId)
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "Pr_HD_BGAmendment_Delete"
@@ -1142,8 +1063,7 @@ Public Class Request
 
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
+        adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureName = "pr_hd_GetLCInquiry"
         adOptions.StoredProcedureParamList = paramlist
         dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1168,8 +1088,7 @@ Public Class Request
         End If
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
+        adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureName = "pr_hd_GetSGInquiry"
         adOptions.StoredProcedureParamList = paramlist
         dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1198,8 +1117,7 @@ Public Class Request
         End If
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-        Dim con As New AdConnectionInfo(_ConnectionString)
-        adOptions.ConnectionInfo = con
+        adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
         adOptions.StoredProcedureName = "pr_hd_GetBGInquiry"
         adOptions.StoredProcedureParamList = paramlist
         dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1216,8 +1134,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adOptions.StoredProcedureName = "pr_hd_lc_GetLcList"
@@ -1236,8 +1152,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
 
             paramlist.Add("@AccountId", AccountId)
@@ -1267,8 +1181,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_lc_GetLCHistoryDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
         Catch ex As Exception
@@ -1288,8 +1200,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_GetSGHistoryDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1310,8 +1220,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_GetBGHistoryDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1331,8 +1239,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_lc_GetLCDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
         Catch ex As Exception
@@ -1352,8 +1258,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_GetBGDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1373,8 +1277,6 @@ Public Class Request
             adOptions.StoredProcedureName = "pr_hd_GetSGDetails"
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adOptions.ConnectionInfo = con
 
             adOptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             dsReq = AdDataAccessComponent.Execute(adOptions)
@@ -1393,7 +1295,6 @@ Public Class Request
         Dim AdoptionFDDetail As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
         Dim _ConnectionString As String = ""
-        Dim con As AdConnectionInfo
 
         Dim IntReturnVal As Integer = 0
         paramList.Add("@p_loginId", UserID)
@@ -1452,7 +1353,6 @@ Public Class Request
 
 
             ConnectionString = AppGlobal.GetConnectionString(orgelementID)
-            Dim con As New AdConnectionInfo(ConnectionString)
             adOptions.ConnectionInfo = New AdConnectionInfo(ConnectionString)
             adOptions.Query = Ssqlquery.ToString
             dsReq = AdDataAccessComponent.Select(adOptions.Query, adOptions.ConnectionInfo)
@@ -1471,7 +1371,6 @@ Public Class Request
 
         Ssqlquery.AppendFormat(String.Format("SELECT amount , lcexpirydate,lcapplicationid FROM lcapplication WHERE lcapplicationno= '{0}'", If(uxLCNumberType, String.Empty).Replace("'", "''")))
         ConnectionString = AppGlobal.GetConnectionString(orgelementID)
-        Dim con As New AdConnectionInfo(ConnectionString)
         adOptions.ConnectionInfo = New AdConnectionInfo(ConnectionString)
         adOptions.Query = Ssqlquery.ToString
         dsReq = AdDataAccessComponent.Select(adOptions.Query, adOptions.ConnectionInfo)
@@ -1495,7 +1394,6 @@ Public Class Request
         End If
         Dim req As New hd_Request
         Dim reqChkBook As New hd_RequestChequeBookIssue
-        Dim newReqId As Integer
 
 
         Using dbConnection As DbConnection = New Database("BankHoConnectionString").CreateConnection()
@@ -1512,9 +1410,8 @@ Public Class Request
                 req.RequestDetails = remarks
                 req.RequestType = New Nullable(Of Integer)(Request.eRequestType.ChequeBookIssue)
                 Dim newRequestId As Integer
-                Dim con = New AdConnectionInfo("BankHoConnectionString")
                 adOptions.Entity = req
-                adOptions.ConnectionInfo = con
+                adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
                 adOptions.Transaction = transaction
                 AdDataAccessComponent.Insert(adOptions)
                 newRequestId = adOptions.NewPkValue
@@ -1912,7 +1809,6 @@ Public Class Request
     Public Function GetRequestDetailsByRequestId(ByVal Requestd As Integer) As DataSet Implements IRequest.GetRequestDetailsByRequestId
 
         Dim ds As DataSet
-        Dim errorMessage As String
 
 
         Try
@@ -2827,8 +2723,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adoptions.ConnectionInfo = con
 
             adoptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adoptions.StoredProcedureName = "pr_hd_BindBank_FT"
@@ -2846,8 +2740,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adoptions.ConnectionInfo = con
 
             adoptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             paramList.Add("@p_BankListId", bankid)
@@ -2999,8 +2891,7 @@ Public Class Request
         Dim _ConnectionString As String = ""
         Try
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adoptions.ConnectionInfo = con
+            adoptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adoptions.StoredProcedureName = "pr_hd_ChequefacilityExistorNot"
             paramList.Add("@P_AccountId", AccountId)
             adoptions.StoredProcedureParamList = paramList
@@ -3021,8 +2912,6 @@ Public Class Request
         Try
             Dim _ConnectionString As String = ""
             _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
-            Dim con As New AdConnectionInfo(_ConnectionString)
-            adoptions.ConnectionInfo = con
 
             adoptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             adoptions.StoredProcedureName = "pr_hd_BGType"
