@@ -34,7 +34,7 @@ Public Class Request
             Else
                 paramList.Add("@BGType", Nothing)
             End If
-            If Not String.IsNullOrEmpty(GuranteeAmount) Then paramList.Add("@GuranteeAmount", Convert.ToDecimal(GuranteeAmount))
+            If Not String.IsNullOrEmpty(GuranteeAmount) Then paramList.Add("@GuranteeAmount", GuranteeAmount)
             If Not String.IsNullOrEmpty(Purpose) Then paramList.Add("@Purpose", Purpose)
             If Not String.IsNullOrEmpty(BeneficiaryName) Then paramList.Add("@Beneficiary", BeneficiaryName)
 
@@ -796,9 +796,9 @@ Public Class Request
         Try
 
             If Not String.IsNullOrEmpty(sgid) Then paramList.Add("@SGApplicationId", Convert.ToInt32(sgid))
-            If Not String.IsNullOrEmpty(GoodsAmount) Then paramList.Add("@OriginalSGAmount", Convert.ToDecimal(GoodsAmount))
-            If Not String.IsNullOrEmpty(NewGoodsQty) Then paramList.Add("@NewSGQty", Convert.ToInt32(NewGoodsQty))
-            If Not String.IsNullOrEmpty(NewGoodsAmount) Then paramList.Add("@NewSGAmount", Convert.ToDecimal(NewGoodsAmount))
+            If Not String.IsNullOrEmpty(GoodsAmount) Then paramList.Add("@OriginalSGAmount", GoodsAmount)
+            If Not String.IsNullOrEmpty(NewGoodsQty) Then paramList.Add("@NewSGQty", NewGoodsQty)
+            If Not String.IsNullOrEmpty(NewGoodsAmount) Then paramList.Add("@NewSGAmount", NewGoodsAmount)
             If Not String.IsNullOrEmpty(NewGoodsDescription) Then paramList.Add("@NewGoodsDescription", NewGoodsDescription)
             paramList.Add("@AuthorizedBy", UserId)
             paramList.Add("@error", String.Empty)
@@ -927,7 +927,7 @@ Public Class Request
             If Not String.IsNullOrEmpty(uxNewApplicantAddress) Then paramList.Add("@NewApplicantAddress", uxNewApplicantAddress)
             If Not String.IsNullOrEmpty(uxNewBeneficiaryName) Then paramList.Add("@NewBeneficiary", uxNewBeneficiaryName)
 
-            If Not String.IsNullOrEmpty(uxGuranteeAmount) Then paramList.Add("@OriginalBGAmount", Convert.ToDecimal(uxGuranteeAmount))
+            If Not String.IsNullOrEmpty(uxGuranteeAmount) Then paramList.Add("@OriginalBGAmount", uxGuranteeAmount)
             If Not String.IsNullOrEmpty(uxIncrementBGAmount) Then paramList.Add("@IncreaseBGAmount", Convert.ToDecimal(uxIncrementBGAmount))
             If Not String.IsNullOrEmpty(uxDecreaseBGAmount) Then paramList.Add("@DecreaseBGAmount", Convert.ToDecimal(uxDecreaseBGAmount))
             If Not String.IsNullOrEmpty(uxNewBGAmounthdn) Then paramList.Add("@NewBGAmount", Convert.ToDecimal(uxNewBGAmounthdn))
@@ -1314,7 +1314,7 @@ Public Class Request
 
             paramList.Add("@p_LoginId", UserID)
 
-            paramList.Add("@p_OrgElementId", (orgelementID))
+            paramList.Add("@p_OrgElementId", orgelementID)
             paramList.Add("@p_RequestStatusId", Request.eRequestStatus.LCAmendment_Pending)
             paramList.Add("@p_RequestDateTime", Now())
 
@@ -2052,27 +2052,27 @@ Public Class Request
             adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
             adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
 
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_method", method)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_noOfInstl", noOfInstal)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_PrinRepayFreq", principleRepaymentFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_IntRepayFreq", interestRepaymentFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_CompFreq", compoundingFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_amount", amount)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_disbDate", disbrushmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstInstDate", firstInstallmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstIntInstDate", firstInterestInstallmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_period", loanPeriod.ToString())
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_periodUnit", loanPeriodUnit)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_rate", interestRate)
+            adOptions.StoredProcedureParamList.Add("@p_method", method)
+            adOptions.StoredProcedureParamList.Add("@p_noOfInstl", noOfInstal)
+            adOptions.StoredProcedureParamList.Add("@p_PrinRepayFreq", principleRepaymentFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_IntRepayFreq", interestRepaymentFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_CompFreq", compoundingFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_amount", amount)
+            adOptions.StoredProcedureParamList.Add("@p_disbDate", disbrushmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_firstInstDate", firstInstallmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_firstIntInstDate", firstInterestInstallmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_period", loanPeriod.ToString())
+            adOptions.StoredProcedureParamList.Add("@p_periodUnit", loanPeriodUnit)
+            adOptions.StoredProcedureParamList.Add("@p_rate", interestRate)
 
-            If (Integer.Parse(method) = Integer.Parse(1037)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_totalInterest", installmentAmount)
+            If method = 1037 Then
+                adOptions.StoredProcedureParamList.Add("@p_totalInterest", installmentAmount)
             End If
-            If (Integer.Parse(method) = Integer.Parse(1038)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_saleValue", installmentAmount)
+            If method = 1038 Then
+                adOptions.StoredProcedureParamList.Add("@p_saleValue", installmentAmount)
             End If
-            If (Integer.Parse(method) = Integer.Parse(1039)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_rentalAmount", installmentAmount)
+            If method = 1039 Then
+                adOptions.StoredProcedureParamList.Add("@p_rentalAmount", installmentAmount)
             End If
 
             sds = AdDataAccessComponent.Execute(adOptions)
@@ -2096,27 +2096,27 @@ Public Class Request
             adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
             adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
 
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_method", method)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_noOfInstl", noOfInstal)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_PrinRepayFreq", principleRepaymentFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_IntRepayFreq", interestRepaymentFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_CompFreq", compoundingFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_amount", amount)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_disbDate", disbrushmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstInstDate", firstInstallmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstIntInstDate", firstInterestInstallmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_period", loanPeriod.ToString())
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_periodUnit", loanPeriodUnit)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_rate", interestRate)
+            adOptions.StoredProcedureParamList.Add("@p_method", method)
+            adOptions.StoredProcedureParamList.Add("@p_noOfInstl", noOfInstal)
+            adOptions.StoredProcedureParamList.Add("@p_PrinRepayFreq", principleRepaymentFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_IntRepayFreq", interestRepaymentFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_CompFreq", compoundingFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_amount", amount)
+            adOptions.StoredProcedureParamList.Add("@p_disbDate", disbrushmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_firstInstDate", firstInstallmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_firstIntInstDate", firstInterestInstallmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_period", loanPeriod.ToString())
+            adOptions.StoredProcedureParamList.Add("@p_periodUnit", loanPeriodUnit)
+            adOptions.StoredProcedureParamList.Add("@p_rate", interestRate)
 
-            If (Integer.Parse(method) = Integer.Parse(1037)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_totalInterest", installmentAmount)
+            If method = 1037 Then
+                adOptions.StoredProcedureParamList.Add("@p_totalInterest", installmentAmount)
             End If
-            If (Integer.Parse(method) = Integer.Parse(1038)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_saleValue", installmentAmount)
+            If method = 1038 Then
+                adOptions.StoredProcedureParamList.Add("@p_saleValue", installmentAmount)
             End If
-            If (Integer.Parse(method) = Integer.Parse(1039)) Then
-                CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_rentalAmount", installmentAmount)
+            If method = 1039 Then
+                adOptions.StoredProcedureParamList.Add("@p_rentalAmount", installmentAmount)
             End If
 
             sds = AdDataAccessComponent.Execute(adOptions)
@@ -2139,15 +2139,15 @@ Public Class Request
             adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
             adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
 
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_emiCalculationType", method)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_interestCompoundingFrequency", InterestCompoundingFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_installmentApplicationFrequency", InstallmentAppliedFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_disbursedAmount", amount)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_disbursementDate", disbrushmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_firstInstallmentDate", firstInstallmentDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_periodInMonths", loanPeriod.ToString())
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_interestRate", interestRate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_expiryDate", ExpiryDate)
+            adOptions.StoredProcedureParamList.Add("@p_emiCalculationType", method)
+            adOptions.StoredProcedureParamList.Add("@p_interestCompoundingFrequency", InterestCompoundingFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_installmentApplicationFrequency", InstallmentAppliedFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_disbursedAmount", amount)
+            adOptions.StoredProcedureParamList.Add("@p_disbursementDate", disbrushmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_firstInstallmentDate", firstInstallmentDate)
+            adOptions.StoredProcedureParamList.Add("@p_periodInMonths", loanPeriod.ToString())
+            adOptions.StoredProcedureParamList.Add("@p_interestRate", interestRate)
+            adOptions.StoredProcedureParamList.Add("@p_expiryDate", ExpiryDate)
 
 
             sds = AdDataAccessComponent.Execute(adOptions)
@@ -2221,17 +2221,17 @@ Public Class Request
             adOptions.StoredProcedureName = "Pr_x_GenerateFDSchedule"
             adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
             adOptions.StoredProcedureParamList = New Dictionary(Of String, Object)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_calculationMethod", calculationMethod)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_periodType", periodUnit)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_period", period)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_amount", amount)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_interestRate", interestRate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_effectiveDate", effectiveDate)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_transferFrequency", transferFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_paymentFrequency", paymentFrequency)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_showRecord", 1)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@p_Out_InterestAmount", 0)
-            CType(adOptions.StoredProcedureParamList, Dictionary(Of String, Object)).Add("@error", String.Empty)
+            adOptions.StoredProcedureParamList.Add("@p_calculationMethod", calculationMethod)
+            adOptions.StoredProcedureParamList.Add("@p_periodType", periodUnit)
+            adOptions.StoredProcedureParamList.Add("@p_period", period)
+            adOptions.StoredProcedureParamList.Add("@p_amount", amount)
+            adOptions.StoredProcedureParamList.Add("@p_interestRate", interestRate)
+            adOptions.StoredProcedureParamList.Add("@p_effectiveDate", effectiveDate)
+            adOptions.StoredProcedureParamList.Add("@p_transferFrequency", transferFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_paymentFrequency", paymentFrequency)
+            adOptions.StoredProcedureParamList.Add("@p_showRecord", 1)
+            adOptions.StoredProcedureParamList.Add("@p_Out_InterestAmount", 0)
+            adOptions.StoredProcedureParamList.Add("@error", String.Empty)
 
             ds = AdDataAccessComponent.Execute(adOptions)
         Catch ex As Exception
@@ -2938,7 +2938,7 @@ Public Class Request
 
             sb.AppendFormat("select (case when isnull(ga.currencyid,0)=0 then (select currencyid  from g_currency  where isnull(isdomestic,0)=1 ) else  ga.currencyid end)currency from b_account b " & _
                             " inner join dbo.g_accounthead ga on b.accountheadid = ga.accountheadid" & _
-                            " where b.accountid ={0} and b.orgelementid = {1}", CStr(AccountID), CStr(Orgelementid))
+                            " where b.accountid ={0} and b.orgelementid = {1}", AccountID, Orgelementid)
             adoptions.Query = sb.ToString()
             adoptions.ConnectionInfo = New AdConnectionInfo(_ConnectionString)
             ds = AdDataAccessComponent.Select(adoptions)
@@ -3001,7 +3001,7 @@ Public Class Request
             If Not String.IsNullOrEmpty(paramList("@error")) Then
                 Throw New ApplicationException(paramList("@error"))
             Else
-                ErrorMsg = Convert.ToString("Cheque Book request saved successfully.")
+                ErrorMsg = "Cheque Book request saved successfully."
             End If
         Catch ex As Exception
             Throw ex
