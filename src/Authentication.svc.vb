@@ -332,7 +332,7 @@ Public Class Authentication
                 tran = connection.BeginTransaction()
                 returnedValue = ValidateAndUpdatePassword(False, LoginId, oldSignPwd, newSignPwd, confirmedSignPwd, tran, errorStr, IS_TRANPASSWORD_REQUIRED)
                 If returnedValue = False AndAlso Not String.IsNullOrEmpty(errorStr) Then
-                    erroRelation = 1  'ePasswordRelation.SignInPassword
+                    erroRelation = ePasswordRelation.SignInPassword
                     tran.Rollback()
                     Exit Function
                 End If
@@ -341,7 +341,7 @@ Public Class Authentication
                     returnedValue = ValidateAndUpdatePassword(True, LoginId, oldTrPwd, newTrPwd, confirmedTrPwd, tran, errorStr, IS_TRANPASSWORD_REQUIRED)
                 End If
                 If returnedValue = False AndAlso Not String.IsNullOrEmpty(errorStr) Then
-                    erroRelation = 2 'ePasswordRelation.TransactionPassword
+                    erroRelation = ePasswordRelation.TransactionPassword
                     tran.Rollback()
                     Exit Function
                 End If

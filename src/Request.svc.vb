@@ -1870,8 +1870,8 @@ Public Class Request
                     Try
 
                         reqAccStatement.RequestDateTime = New Nullable(Of Date)(DateTime.Now)
-                        reqAccStatement.RequestStatusId = New Nullable(Of Integer)(601) 'req status Pending
-                        reqAccStatement.RequestType = New Nullable(Of Integer)(6)
+                        reqAccStatement.RequestStatusId = New Nullable(Of Integer)(Request.eRequestStatus.Account_Statement_Pending)
+                        reqAccStatement.RequestType = New Nullable(Of Integer)(Request.eRequestType.Account_Statement)
                         reqAccStatement.AccountId = New Nullable(Of Integer)(AccountId)
                         reqAccStatement.LoginId = New Nullable(Of Integer)(loginId)
                         reqAccStatement.OrgElementId = New Nullable(Of Integer)(orgElementId)
