@@ -25,8 +25,7 @@ Public Class Authentication
     ''' <returns>Returns well formed dataset on successful authentication. In case of failure, throws an exception.</returns>
     ''' <exception cref="System.ApplicationException">Throws an exception in case of any error occured while authenticating.</exception>
     Function AuthenticateTranPwd(ByVal userName As String, ByVal password As String, ByVal sessionId As String, ByVal loginInfo As String, ByVal CheckTran As Integer) As DataSet Implements IAuthentication.AuthenticateTranPwd
-        Dim dtUser As New DataTable
-        dtUser = New DataTable("AuthDataTable")
+        Dim dtUser As New DataTable("AuthDataTable")
         dtUser.Columns.AddRange(New DataColumn() {New DataColumn("userId"), New DataColumn("ClientId"), New DataColumn("OrgElementId"), New DataColumn("IsNeverChangedPwd"), New DataColumn("BranchConnectionStringName"), New DataColumn("userLastLogInTime"), New DataColumn("isNaverChangeLoginName")})
 
         Dim options As New AdDataAccessOptions
@@ -84,8 +83,7 @@ Public Class Authentication
     ''' <exception cref="System.ApplicationException">Throws an exception in case of any error occured while authenticating.</exception>
     Function Authenticate(ByVal userName As String, ByVal password As String, ByVal sessionId As String, ByVal loginInfo As String) As DataSet Implements IAuthentication.Authenticate
 
-        Dim dtUser As New DataTable
-        dtUser = New DataTable("AuthDataTable")
+        Dim dtUser As New DataTable("AuthDataTable")
         dtUser.Columns.AddRange(New DataColumn() {New DataColumn("userId"), New DataColumn("ClientId"), New DataColumn("OrgElementId"), New DataColumn("IsNeverChangedPwd"), New DataColumn("BranchConnectionStringName"), New DataColumn("userLastLogInTime"), New DataColumn("isNaverChangeLoginName")})
 
         Dim options As New AdDataAccessOptions
@@ -274,9 +272,7 @@ Public Class Authentication
 
     Function GetLoginPloicy() As DataSet Implements IAuthentication.GetLoginPloicy
         Dim sbQuery As New StringBuilder
-        Dim options As New AdDataAccessOptions
         Try
-            Dim dsTemp As New DataSet("GetLoginPloicy")
             sbQuery.AppendFormat("SELECT TOP(1)* FROM hd_LoginPolicy where ApplicableDate <= GETDATE() ORDER BY ApplicableDate DESC")
             Return AdDataAccessComponent.Select(sbQuery.ToString, "BankHoConnectionString")
         Catch ex As Exception
@@ -446,7 +442,7 @@ Public Class Authentication
         Else
 
             Using Connection As DbConnection = (New Database("BankHoConnectionString")).CreateConnection
-                Dim SMTPPwd As String
+                Dim SMTPUser As String
                 Connection.Open()
                 Dim Tran As DbTransaction
                 Tran = Connection.BeginTransaction()
@@ -476,37 +472,37 @@ Public Class Authentication
                         Dim dsi As New DataSet
                         mailTo = EmailID.ToString()
                         Dim remark As String = "Login the Internet Banking using above passwords .The validity of passwords only today itself."
-                        SMTPPwd = dsTemp.Tables(0).Rows(0)("EmailId").ToString()
+                        SMTPUser = dsTemp.Tables(0).Rows(0)("EmailId").ToString()
                         Dim subject As String = "Internet banking Forgot Password Request Details"
                         Dim url As String = IIf(Not dsTemp.Tables(0).Rows(0)("IBLink").ToString().Equals(String.Empty), dsTemp.Tables(0).Rows(0)("IBLink").ToString(), String.Empty)
 
-                        Dim lsm As New System.Text.StringBuilder
+                        Dim mailBody As New System.Text.StringBuilder
 
-                        lsm.Length = 0
-                        lsm.Append("<br>Internet banking Forgot password Request details are as follows.<br>")
-                        lsm.Append("<br>Customer Id : " + CustomerId + "<br>")
-                        lsm.Append("<br>Sign In Password : " + SignInPwd + "<br>")
+                        mailBody.Length = 0
+                        mailBody.Append("<br>Internet banking Forgot password Request details are as follows.<br>")
+                        mailBody.Append("<br>Customer Id : " + CustomerId + "<br>")
+                        mailBody.Append("<br>Sign In Password : " + SignInPwd + "<br>")
                         ''Transaction Pwd'
                         dsi = IsTranpasswordRequired(Tran)
                         If dsi.Tables.Count > 0 AndAlso dsi.Tables(0).Rows.Count > 0 Then
                             If dsi.Tables(0).Rows(0)("value").ToString = "0" Then
 
                             ElseIf dsi.Tables(0).Rows(0)("value").ToString = "1" Then
-                                lsm.Append("<br>Transaction In Password : " + TransactionPwd + "<br>")
+                                mailBody.Append("<br>Transaction In Password : " + TransactionPwd + "<br>")
                             End If
                         End If
 
-                        lsm.Append("<br>Remark : " + remark + "<br>")
-                        lsm.Append("<br>Internet Banking Link : " + url + "<br>")
+                        mailBody.Append("<br>Remark : " + remark + "<br>")
+                        mailBody.Append("<br>Internet Banking Link : " + url + "<br>")
 
                         If (LOGINDETAILS_MEDIA = 2) Or (LOGINDETAILS_MEDIA = 3) Then
 
-                            Dim mm As New MailMessage(SMTPPwd.ToString(), mailTo.ToString(), subject.ToString(), lsm.ToString())
+                            Dim mm As New MailMessage(SMTPUser, mailTo, subject, mailBody.ToString())
                             mm.Priority = MailPriority.High
                             mm.IsBodyHtml = True
                             Dim sc As New SmtpClient(dsTemp.Tables(0).Rows(0)("SmtpClient").ToString())
                             sc.DeliveryMethod = SmtpDeliveryMethod.Network
-                            SMTPPwd = dsTemp.Tables(0).Rows(0)("EmailId").ToString()
+                            SMTPUser = dsTemp.Tables(0).Rows(0)("EmailId").ToString()
                             Dim SmtpHost As String = dsTemp.Tables(0).Rows(0)("SmtpClient").ToString()
                             Dim EnableSsl As Boolean = dsTemp.Tables(0).Rows(0)("IsEnableSsl").ToString()
                             Dim pwd1 As Byte()
@@ -522,7 +518,7 @@ Public Class Authentication
                             If Not IsDBNull(dsTemp.Tables(0).Rows(0)("PortNumber")) Then
                                 SmtpPortNumber = CInt(dsTemp.Tables(0).Rows(0)("PortNumber").ToString())
                             End If
-                            sc.Credentials = New System.Net.NetworkCredential(SMTPPwd, pwd2)
+                            sc.Credentials = New System.Net.NetworkCredential(SMTPUser, pwd2)
                             sc.Port = SmtpPortNumber
                             sc.Host = SmtpHost
                             sc.EnableSsl = EnableSsl
@@ -533,7 +529,7 @@ Public Class Authentication
                         'Send SMS
                         If (LOGINDETAILS_MEDIA = 1) Or (LOGINDETAILS_MEDIA = 3) Then
                             Dim signText As New StringBuilder()
-                            lsm.Length = 0
+                            mailBody.Length = 0
                             signText.AppendLine("Internet banking Forgot password Request details are as follows." + Environment.NewLine)
                             signText.AppendLine(" Customer Id : " + CustomerId + Environment.NewLine)
                             signText.AppendLine(" Sign In Password : " + SignInPwd + Environment.NewLine)
@@ -680,14 +676,14 @@ Public Class Authentication
     Public Function GenerateRandomPassword() As String Implements IAuthentication.GenerateRandomPassword
         Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
-        Dim connectionInfoFinYear As AdConnectionInfo
+        Dim connectionInfo As AdConnectionInfo
         Try
             paramList.Clear()
             paramList.Add("@p_out_Password", Nothing)
             options.StoredProcedureParamList = paramList
             options.StoredProcedureName = "pr_hd_GenerateRandomPwd"
-            connectionInfoFinYear = New AdConnectionInfo("BankHoConnectionString")
-            options.ConnectionInfo = connectionInfoFinYear
+            connectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            options.ConnectionInfo = connectionInfo
             options.StoredProcedureParamList = paramList
             AdDataAccessComponent.Execute(options)
             If Not String.IsNullOrEmpty(paramList("@error").ToString()) Then
@@ -699,7 +695,7 @@ Public Class Authentication
         Finally
             options = Nothing
             paramList = Nothing
-            connectionInfoFinYear = Nothing
+            connectionInfo = Nothing
         End Try
     End Function
     ''' <summary>
@@ -750,10 +746,10 @@ Public Class Authentication
             Return False
         End If
 
-        If CType(newPassword, String) = Nothing Then
+        If newPassword = Nothing Then
             errorStr = "Enter new password."
             Return False
-        ElseIf CType(confirmedPassword, String) = Nothing Then
+        ElseIf confirmedPassword = Nothing Then
             errorStr = "Re-enter password for confirmation."
             Return False
         Else
@@ -806,7 +802,7 @@ Public Class Authentication
         End Try
     End Function
 
-    Private Function GetLoginDetails(ByVal LoginId As Integer, Optional ByVal dbTransaction1 As DbTransaction = Nothing) As DataTable
+    Private Function GetLoginDetails(ByVal LoginId As Integer, Optional ByVal dbTransaction As DbTransaction = Nothing) As DataTable
         Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
         Dim loginDetails As New DataTable
@@ -814,7 +810,7 @@ Public Class Authentication
             paramList.Clear()
             paramList.Add("@P_loginId", LoginId)
             options.StoredProcedureParamList = paramList
-            options.Transaction = dbTransaction1
+            options.Transaction = dbTransaction
             options.StoredProcedureName = "pr_hd_getloginDetailsforChangePwd"
             options.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
             loginDetails = AdDataAccessComponent.Execute(options).Tables(0)
@@ -825,7 +821,7 @@ Public Class Authentication
         End Try
     End Function
 
-    Private Function GetDataSetByQuery(ByVal query As String, Optional ByVal dbTransaction1 As DbTransaction = Nothing, Optional ByVal connectionString As String = Nothing) As DataSet
+    Private Function GetDataSetByQuery(ByVal query As String, Optional ByVal dbTransaction As DbTransaction = Nothing, Optional ByVal connectionString As String = Nothing) As DataSet
         Dim options As New AdDataAccessOptions
         Dim dsData As New DataSet
         Dim connectionInfo As AdConnectionInfo
@@ -837,8 +833,8 @@ Public Class Authentication
             End If
             options.ConnectionInfo = connectionInfo
             options.Query = query
-            If dbTransaction1 IsNot Nothing Then
-                options.Transaction = dbTransaction1
+            If dbTransaction IsNot Nothing Then
+                options.Transaction = dbTransaction
             End If
             Return AdDataAccessComponent.Select(options)
         Catch ex As Exception
@@ -849,7 +845,7 @@ Public Class Authentication
         End Try
     End Function
 
-    Private Sub UpdatePassword(ByVal pwd As String, ByVal userId As Integer, ByVal isTransaction As Boolean, ByRef errorStr As String, Optional ByVal dbTransaction1 As DbTransaction = Nothing)
+    Private Sub UpdatePassword(ByVal pwd As String, ByVal userId As Integer, ByVal isTransaction As Boolean, ByRef errorStr As String, Optional ByVal dbTransaction As DbTransaction = Nothing)
         Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
         Dim connectionInfo As AdConnectionInfo
@@ -865,8 +861,8 @@ Public Class Authentication
             paramList.Add("@p_password", newPwd) 'already encrypted password
             paramList.Add("@p_userId", userId)
             paramList.Add("@p_isTransaction", isTransaction)
-            If dbTransaction1 IsNot Nothing Then
-                options.Transaction = dbTransaction1
+            If dbTransaction IsNot Nothing Then
+                options.Transaction = dbTransaction
             End If
             options.StoredProcedureParamList = paramList
             options.StoredProcedureName = "pr_hd_UpdatePassword"
@@ -975,7 +971,7 @@ Public Class Authentication
 
         Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
-        Dim connectionInfoFinYear As New AdConnectionInfo
+        Dim connectionInfo As New AdConnectionInfo
         Try
             paramList.Add("@p_LoginName", LoginName)
             paramList.Add("@p_Pwd", password)
@@ -983,8 +979,8 @@ Public Class Authentication
             paramList.Add("@p_TranPwd", TranPass)
             options.StoredProcedureParamList = paramList
             options.StoredProcedureName = "pr_hd_CreateCorporateLoginUsers"
-            connectionInfoFinYear = New AdConnectionInfo("BankHoConnectionString")
-            options.ConnectionInfo = connectionInfoFinYear
+            connectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            options.ConnectionInfo = connectionInfo
             AdDataAccessComponent.Execute(options)
             If Not String.IsNullOrEmpty(paramList("@error")) Then
                 Throw New ApplicationException(paramList("@error"))
@@ -1042,14 +1038,14 @@ Public Class Authentication
     Public Function GenerateRandomPassword(ByVal transaction As DbTransaction) As String
         Dim options As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
-        Dim connectionInfoFinYear As AdConnectionInfo
+        Dim connectionInfo As AdConnectionInfo
         Try
             paramList.Clear()
             paramList.Add("@p_out_Password", Nothing)
             options.StoredProcedureParamList = paramList
             options.StoredProcedureName = "pr_hd_GenerateRandomPwd"
-            connectionInfoFinYear = New AdConnectionInfo("BankHoConnectionString")
-            options.ConnectionInfo = connectionInfoFinYear
+            connectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            options.ConnectionInfo = connectionInfo
             options.StoredProcedureParamList = paramList
             options.Transaction = transaction
             AdDataAccessComponent.Execute(options)
@@ -1062,7 +1058,7 @@ Public Class Authentication
         Finally
             options = Nothing
             paramList = Nothing
-            connectionInfoFinYear = Nothing
+            connectionInfo = Nothing
         End Try
     End Function
 
