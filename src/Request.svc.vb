@@ -450,7 +450,6 @@ Public Class Request
 
         Dim paramList As New Dictionary(Of String, Object)
         Dim adOptions As New AdDataAccessOptions
-        Dim dsReq As New Dictionary(Of String, Object)
 
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
@@ -480,11 +479,11 @@ Public Class Request
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
-                Catch dbConcurrencyEx As Exception
+                Catch ex As Exception
                     If transaction.Connection IsNot Nothing Then
                         transaction.Rollback()
                     End If
-                    Throw dbConcurrencyEx
+                    Throw ex
                 Finally
                     transaction = Nothing
                     db = Nothing
@@ -503,7 +502,6 @@ Public Class Request
     Public Function SaveSGBankMessage(ByVal id As Integer, ByVal uxSGIsAccepted As Boolean, ByVal uxSGRemarks As String, ByVal UserId As Integer, ByVal uxSGSystemId As String, ByVal orgelementid As Integer) As Integer Implements IRequest.SaveSGBankMessage
         Dim paramList As New Dictionary(Of String, Object)
         Dim adOptions As New AdDataAccessOptions
-        Dim dsReq As New Dictionary(Of String, Object)
 
         Dim _ConnectionString As String = ""
         _ConnectionString = AppGlobal.GetConnectionString(orgelementid)
@@ -534,11 +532,11 @@ Public Class Request
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
-                Catch dbConcurrencyEx As Exception
+                Catch ex As Exception
                     If transaction.Connection IsNot Nothing Then
                         transaction.Rollback()
                     End If
-                    Throw dbConcurrencyEx
+                    Throw ex
                 Finally
                     transaction = Nothing
                     db = Nothing
@@ -611,11 +609,11 @@ Public Class Request
                     AdDataAccessComponent.Execute(adOptions)
                     transaction.Commit()
 
-                Catch dbConcurrencyEx As Exception
+                Catch ex As Exception
                     If transaction.Connection IsNot Nothing Then
                         transaction.Rollback()
                     End If
-                    Throw dbConcurrencyEx
+                    Throw ex
                 Finally
                     transaction = Nothing
                     db = Nothing
@@ -696,11 +694,11 @@ Public Class Request
                     Throw New ApplicationException(CType(paramList("@error"), String))
                 End If
                 transaction.Commit()
-            Catch dbConcurrencyEx As Exception
+            Catch ex As Exception
                 If transaction.Connection IsNot Nothing Then
                     transaction.Rollback()
                 End If
-                Throw dbConcurrencyEx
+                Throw ex
             Finally
                 transaction = Nothing
                 dbConnection.Close()
@@ -713,7 +711,7 @@ Public Class Request
         Dim adOptions As New AdDataAccessOptions
         Dim query As New Text.StringBuilder
 
-        Dim retrunValue As Integer = 0
+        Dim returnValue As Integer = 0
 
         Dim paramList As New Dictionary(Of String, Object)
         Dim _ConnectionString As String = ""
@@ -729,7 +727,7 @@ Public Class Request
         Catch ex As Exception
             Throw ex
         End Try
-        Return retrunValue
+        Return returnValue
     End Function
 
     Public Function GetLCAmendment(ByVal AccountId As Integer, ByVal orgelementid As Integer) As System.Data.DataSet Implements IRequest.GetLCAmendment
@@ -1292,7 +1290,7 @@ Public Class Request
         Dim dsReq As New DataSet
         Dim dsReq1 As New DataSet
         Dim adOptions As New AdDataAccessOptions
-        Dim AdoptionFDDetail As New AdDataAccessOptions
+        Dim adOptionsCheck As New AdDataAccessOptions
         Dim paramList As New Dictionary(Of String, Object)
         Dim _ConnectionString As String = ""
 
@@ -1302,10 +1300,10 @@ Public Class Request
         paramList.Add("@p_LCApplicationID", lcapplicationid)
         paramList.Add("@p_LCApplicationNo", LCNumberType)
         paramList.Add("@p_AmendmentDate", CType(uxAmendmentDate, Date))
-        AdoptionFDDetail.StoredProcedureName = "Pr_c_CheckLCAmendmentRequest"
-        AdoptionFDDetail.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-        AdoptionFDDetail.StoredProcedureParamList = paramList
-        dsReq = AdDataAccessComponent.Execute(AdoptionFDDetail)
+        adOptionsCheck.StoredProcedureName = "Pr_c_CheckLCAmendmentRequest"
+        adOptionsCheck.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+        adOptionsCheck.StoredProcedureParamList = paramList
+        dsReq = AdDataAccessComponent.Execute(adOptionsCheck)
         If dsReq.Tables(0).Rows.Count > 0 Then
             IntReturnVal = 0
         Else
@@ -1506,23 +1504,23 @@ Public Class Request
     End Function
 
     Public Function SaveStopPaymentRequest(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer) As Integer Implements IRequest.SaveStopPaymentRequest
-        Dim adOptionsFDDetail As New AdDataAccessOptions
+        Dim adOptionsCheck As New AdDataAccessOptions
         Dim adOptions As New AdDataAccessOptions
-        Dim paramListFDDetail As New Dictionary(Of String, Object)
+        Dim paramListCheck As New Dictionary(Of String, Object)
         Dim paramList As New Dictionary(Of String, Object)
         Dim intReqId As Integer = 0
         Dim ds As DataSet
         Try
-            adOptionsFDDetail.StoredProcedureName = "Pr_c_CheckStopPaymentRequest"
-            adOptionsFDDetail.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            paramListFDDetail.Add("@p_loginId", loginId)
-            paramListFDDetail.Add("@p_AccountId", AccountId)
-            paramListFDDetail.Add("@p_chequeNo", chequeNo)
-            paramListFDDetail.Add("@p_ChequeBookNumber", ChequeBookNumber)
-            paramListFDDetail.Add("@p_chqueDate", chqueDate)
-            paramListFDDetail.Add("@p_amount", amount)
-            adOptionsFDDetail.StoredProcedureParamList = paramListFDDetail
-            ds = AdDataAccessComponent.Execute(adOptionsFDDetail)
+            adOptionsCheck.StoredProcedureName = "Pr_c_CheckStopPaymentRequest"
+            adOptionsCheck.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            paramListCheck.Add("@p_loginId", loginId)
+            paramListCheck.Add("@p_AccountId", AccountId)
+            paramListCheck.Add("@p_chequeNo", chequeNo)
+            paramListCheck.Add("@p_ChequeBookNumber", ChequeBookNumber)
+            paramListCheck.Add("@p_chqueDate", chqueDate)
+            paramListCheck.Add("@p_amount", amount)
+            adOptionsCheck.StoredProcedureParamList = paramListCheck
+            ds = AdDataAccessComponent.Execute(adOptionsCheck)
             If ds.Tables(0).Rows.Count > 0 Then
                 intReqId = 0
             Else
@@ -2507,27 +2505,27 @@ Public Class Request
     End Function
 
     Public Function SaveStopPaymentRequest_IBL(ByVal loginId As Integer, ByVal orgElementId As Integer, ByVal AccountId As Integer, ByVal chequeNo As Integer, ByVal chqueDate As DateTime, ByVal issuedTo As String, ByVal amount As Decimal, ByVal remarks As String, ByVal ChequeBookNumber As Integer, ByVal ChoiceNo As Integer, ByVal chequeNumbers As String, ByVal fromRange As String, ByVal toRange As String, ByVal RangeRemark As String, ByVal ChequeNumbersInRange As String, ByVal ChequeBookDetailId As String, ByVal ChooseOption As Integer) As Integer Implements IRequest.SaveStopPaymentRequest_IBL
-        Dim adOptionsFDDetail As New AdDataAccessOptions
+        Dim adOptionsCheck As New AdDataAccessOptions
         Dim adOptions As New AdDataAccessOptions
-        Dim paramListFDDetail As New Dictionary(Of String, Object)
+        Dim paramListCheck As New Dictionary(Of String, Object)
         Dim paramList As New Dictionary(Of String, Object)
         Dim intReqId As Integer = 0
         Dim ds As DataSet
         Try
-            adOptionsFDDetail.StoredProcedureName = "Pr_c_CheckStopPaymentRequest"
-            adOptionsFDDetail.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            paramListFDDetail.Add("@p_loginId", loginId)
-            paramListFDDetail.Add("@p_AccountId", AccountId)
-            paramListFDDetail.Add("@p_chequeNo", chequeNo)
-            paramListFDDetail.Add("@p_ChequeBookNumber", ChequeBookNumber)
-            paramListFDDetail.Add("@p_chqueDate", chqueDate)
-            paramListFDDetail.Add("@p_amount", amount)
-            paramListFDDetail.Add("@P_ChooseOption", ChooseOption)
-            paramListFDDetail.Add("@P_ChequeBookDetailId", ChequeBookDetailId)
-            paramListFDDetail.Add("@P_ChequeNumber", ChequeNumbersInRange)
+            adOptionsCheck.StoredProcedureName = "Pr_c_CheckStopPaymentRequest"
+            adOptionsCheck.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            paramListCheck.Add("@p_loginId", loginId)
+            paramListCheck.Add("@p_AccountId", AccountId)
+            paramListCheck.Add("@p_chequeNo", chequeNo)
+            paramListCheck.Add("@p_ChequeBookNumber", ChequeBookNumber)
+            paramListCheck.Add("@p_chqueDate", chqueDate)
+            paramListCheck.Add("@p_amount", amount)
+            paramListCheck.Add("@P_ChooseOption", ChooseOption)
+            paramListCheck.Add("@P_ChequeBookDetailId", ChequeBookDetailId)
+            paramListCheck.Add("@P_ChequeNumber", ChequeNumbersInRange)
 
-            adOptionsFDDetail.StoredProcedureParamList = paramListFDDetail
-            ds = AdDataAccessComponent.Execute(adOptionsFDDetail)
+            adOptionsCheck.StoredProcedureParamList = paramListCheck
+            ds = AdDataAccessComponent.Execute(adOptionsCheck)
             If ds.Tables(0).Rows.Count > 0 Then
                 intReqId = 0
             Else
@@ -2628,11 +2626,8 @@ Public Class Request
     Public Function SaveIntraBankFundTransfer(ByVal AccountId As Integer, ByVal userid As Integer, ByVal orgelementid As Integer, ByVal RequestStatus As String, ByVal RequestType As String, ByVal FundTransferType As Integer, ByVal uxBenAccNo As String, ByVal uxAmount As String, ByVal uxRemarks As String, ByVal FromAccountNumber As String, ByVal FromOrgElementId As Integer, ByVal ToOrgElementId As Integer) As Integer Implements IRequest.SaveIntraBankFundTransfer
         Try
             Dim dsReq As New DataSet
-            Dim Result2 As New DataSet
             Dim adOptions As New AdDataAccessOptions
-            Dim adOptions1 As New AdDataAccessOptions
             Dim paramlist As New Dictionary(Of String, Object)
-            Dim paramlist1 As New Dictionary(Of String, Object)
             Dim retNewReqId As Integer = 0
 
             paramlist.Add("@p_AccountId", AccountId)
@@ -2672,11 +2667,8 @@ Public Class Request
     Public Function SaveInterBankFundTransfer(ByVal AccountId As Integer, ByVal userid As Integer, ByVal orgelementid As Integer, ByVal RequestStatus As String, ByVal RequestType As String, ByVal FundTransferType As Integer, ByVal bank As String, ByVal branch As String, ByVal uxBenAccNo As String, ByVal uxAmount As String, ByVal uxRemarks As String, ByVal FromAccountNumber As String, ByVal FromOrgElementId As Integer, ByVal bankname As String, ByVal branchname As String) As Integer Implements IRequest.SaveInterBankFundTransfer
         Try
             Dim dsReq As New DataSet
-            Dim Result2 As New DataSet
             Dim adOptions As New AdDataAccessOptions
-            Dim adOptions1 As New AdDataAccessOptions
             Dim paramlist As New Dictionary(Of String, Object)
-            Dim paramlist1 As New Dictionary(Of String, Object)
             Dim retNewReqId As Integer = 0
 
             paramlist.Add("@p_AccountId", AccountId)
