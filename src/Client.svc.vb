@@ -22,8 +22,7 @@ Public Class Client
             cni = New AdConnectionInfo(branchConnectionStringName)
             adda.ConnectionInfo = cni
             result = AdDataAccessComponent.Execute(adda)
-            Dim x = storedProcedureParamList("@error").ToString()
-            If Not String.IsNullOrEmpty(x) Then
+            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
                 Throw New ApplicationException(storedProcedureParamList("@error").ToString())
             End If
             Return result
@@ -43,7 +42,6 @@ Public Class Client
         Dim adda As New AdDataAccessOptions
         Dim storedProcedureParamList As New Dictionary(Of String, Object)
         Dim result As New DataSet
-        Dim result1 As New DataSet("AccountDetails")
         Dim cn As String
         Dim cni As AdConnectionInfo
 
@@ -51,13 +49,11 @@ Public Class Client
             storedProcedureParamList.Add("@p_accountId", accountId)
             adda.StoredProcedureParamList = storedProcedureParamList
             adda.StoredProcedureName = "pr_hd_getAccountDetails"
-            cn = ""
             cn = AppGlobal.GetConnectionString(orgElementId)
             cni = New AdConnectionInfo(cn)
             adda.ConnectionInfo = cni
             result = AdDataAccessComponent.Execute(adda)
-            Dim x = storedProcedureParamList("@error").ToString()
-            If Not String.IsNullOrEmpty(x) Then
+            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
                 Throw New ApplicationException(storedProcedureParamList("@error").ToString())
             End If
             Return result
@@ -92,18 +88,18 @@ Public Class Client
 
     End Function
     Function getYear() As System.Data.DataSet Implements IClient.getYear
-        Dim sqlDa As AdDataAccessOptions = New AdDataAccessOptions()
+        Dim options As New AdDataAccessOptions
         Try
             Dim stmtBuilder As StringBuilder = New StringBuilder
             stmtBuilder.Append(" SELECT * FROM HD_YEAR ")
-            sqlDa.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            sqlDa.Query = stmtBuilder.ToString
-            Dim ds As DataSet = AdDataAccessComponent.Select(sqlDa.Query, sqlDa.ConnectionInfo)
+            options.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            options.Query = stmtBuilder.ToString
+            Dim ds As DataSet = AdDataAccessComponent.Select(options.Query, options.ConnectionInfo)
             Return ds
         Catch ex As Exception
             Throw ex
         Finally
-            sqlDa = Nothing
+            options = Nothing
         End Try
     End Function
 
@@ -132,8 +128,7 @@ Public Class Client
             adda.ConnectionInfo = New AdConnectionInfo(conString)
             Dim result As DataSet
             result = AdDataAccessComponent.Execute(adda)
-            Dim x = storedProcedureParamList("@error").ToString()
-            If Not String.IsNullOrEmpty(x) Then
+            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
                 Throw New ApplicationException(storedProcedureParamList("@error").ToString())
             End If
 
@@ -161,8 +156,7 @@ Public Class Client
             adda.ConnectionInfo = New AdConnectionInfo(cn)
             Dim result As DataSet
             result = AdDataAccessComponent.Execute(adda)
-            Dim x = storedProcedureParamList("@error").ToString()
-            If Not String.IsNullOrEmpty(x) Then
+            If Not String.IsNullOrEmpty(storedProcedureParamList("@error").ToString()) Then
                 Throw New ApplicationException(storedProcedureParamList("@error").ToString())
             End If
             Return result
