@@ -11,10 +11,7 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
     Private json As String = String.Empty
 
     Public Function GetMessage(ByVal DepositeSchemeId As Integer, ByVal ClientId As Integer, ByVal DepositeAmt As Decimal, ByVal DepositePeriod As Integer, ByVal TrfAccNo As String) As String Implements IFDAccountOpening.GetMessage
-        Dim options As New AdDataAccessOptions
-        Dim errMsg As String = String.Empty
 
-        Dim returnItemValue As String = String.Empty
 
         Try
             If Not validate("DepositSchemeIdFD", DepositeSchemeId.ToString) Then
@@ -52,8 +49,7 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
 
     Public Function validate(ByVal Item As String, ByVal ItemValue As String) As Boolean
         Try
-            Dim returnItemValue As String = String.Empty
-            returnItemValue = GetList(Item, ItemValue)
+            Dim returnItemValue As String = GetList(Item, ItemValue)
             If returnItemValue = "99" Then
                 Return False
             Else
@@ -65,15 +61,10 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
     End Function
 
     Private Sub ValidateFDAccount(ByVal DepositeSchemeId As Integer, ByVal ClientId As Integer, ByVal DepositeAmt As Decimal, ByVal DepositePeriod As Integer, ByVal TrfAccNo As String)
-        Dim errMsg As String = String.Empty
-        Dim sb As New Text.StringBuilder
-        Dim ds As New DataSet
         Dim Options As New AdDataAccessOptions
         Dim dsOut As New DataSet
 
         Try
-            'create the options object which needs to befilled
-            Options = New AdDataAccessOptions
 
             'fill the options object with information required to make a call 
 
@@ -104,9 +95,6 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
     End Sub
 
     Public Function GetRdDetails(ByVal DepositSchemeId As Integer, ByVal ClientId As Integer, ByVal InstallmentAmt As Decimal, ByVal DepositPeriod As Integer, ByVal InstallmentFrequency As Integer, ByVal TrfAccNo As String) As String Implements IFDAccountOpening.GetRdDetails
-        Dim options As New AdDataAccessOptions
-        Dim errMsg As String = String.Empty
-        Dim returnItemValue As String = String.Empty
         Try
 
             If DepositSchemeId.ToString = String.Empty Then
@@ -145,15 +133,10 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
     End Function
 
     Private Sub ValidateRDAccount(ByVal DepositSchemeId As Integer, ByVal ClientId As Integer, ByVal InstallmentAmt As Decimal, ByVal DepositPeriod As Integer, ByVal InstallmentFrequency As Integer, ByVal TrfAccNo As String)
-        Dim errMsg As String = String.Empty
-        Dim sb As New Text.StringBuilder
-        Dim ds As New DataSet
         Dim Options As New AdDataAccessOptions
         Dim dsOut As New DataSet
 
         Try
-            'create the options object which needs to befilled
-            Options = New AdDataAccessOptions
 
             'Connection Info
             Options.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
@@ -234,9 +217,9 @@ Public Class FDAccountOpening : Implements IFDAccountOpening
                 JSONString.Append("{")
                 For j As Integer = 0 To table.Columns.Count - 1
                     If j < table.Columns.Count - 1 Then
-                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + JsonText(table.Rows(i)(j).ToString()) + """,")
+                        JSONString.Append("""" + table.Columns(j).ColumnName + """:""" + JsonText(table.Rows(i)(j).ToString()) + """,")
                     ElseIf j = table.Columns.Count - 1 Then
-                        JSONString.Append("""" + table.Columns(j).ColumnName.ToString() + """:""" + JsonText(table.Rows(i)(j).ToString()) + """")
+                        JSONString.Append("""" + table.Columns(j).ColumnName + """:""" + JsonText(table.Rows(i)(j).ToString()) + """")
                     End If
                 Next
                 If i = table.Rows.Count - 1 Then
