@@ -40,8 +40,7 @@ Public Class FundTransfer : Implements MelleLio.WsHelpDesk.IFundTransfer
             Dim hoConStringName As String = dsOut.Tables(0).Rows(0)("ho_ac_con_string_name")
 
             'open from account connection
-            Dim db1 As Database = New Database(fromAcConStringName)
-            dbFromAc = db1.CreateConnection()
+            dbFromAc = New Database(fromAcConStringName).CreateConnection()
             dbFromAc.Open()
             trans.Add(FromAccConKey, dbFromAc.BeginTransaction())
             'debit the from account
@@ -52,16 +51,14 @@ Public Class FundTransfer : Implements MelleLio.WsHelpDesk.IFundTransfer
             'for to account(assumption: connection pooling is working, hence less expensive operation)
 
             If fromAcConStringName.ToLower() <> toAcConStringName.ToLower() Then
-                Dim db2 As Database = New Database(toAcConStringName)
-                dbToAc = db2.CreateConnection()
+                dbToAc = New Database(toAcConStringName).CreateConnection()
                 dbToAc.Open()
                 trans.Add(ToAccConKey, dbToAc.BeginTransaction())
                 TransferAtToAccount(trans(ToAccConKey), toAcConStringName, xmlOut)
 
                 If fromAcConStringName.ToLower() <> hoConStringName.ToLower() AndAlso toAcConStringName.ToLower() <> hoConStringName.ToLower() Then
 
-                    Dim db3 As Database = New Database(hoConStringName)
-                    dbHO = db3.CreateConnection()
+                    dbHO = New Database(hoConStringName).CreateConnection()
                     dbHO.Open()
                     trans.Add(HoConKey, dbHO.BeginTransaction())
                     TransferAtHO(trans(HoConKey), hoConStringName, xmlOut)
