@@ -1,4 +1,4 @@
-''' <summary>G1–G5: AppGlobal.svc. Own rows use ids 6000–6999.</summary>
+''' <summary>AppGlobal.svc. Own rows use ids 6000–6999.</summary>
 Public Class AppGlobalTests
 
     ''' <summary>Client 6000 with account 6000 (head 6000, account type 6001) of login 6000 (module 2); login 6001 has no module.</summary>

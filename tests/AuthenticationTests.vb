@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>A1–A10: Authentication.svc against the database stand-in and the mail sink on 127.0.0.1:2525.</summary>
+''' <summary>Authentication.svc against the database stand-in and the mail sink on 127.0.0.1:2525.</summary>
 Public Class AuthenticationTests
 
     ' A login of the tests' own (LoginId = CustomerId = ClientId = id, branch 1), with its passwords stored as Encrypt's bytes.

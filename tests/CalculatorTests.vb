@@ -1,4 +1,4 @@
-''' <summary>R6-R10: the calculators compute their figures from the inputs (figures worked out by hand).</summary>
+''' <summary>The calculators compute their figures from the inputs (figures worked out by hand).</summary>
 Public Class CalculatorTests
 
     Private Shared ReadOnly Jan1 As New Date(2026, 1, 1)

@@ -1,4 +1,4 @@
-''' <summary>C1–C3, T1 and F1–F6: accounts, ledger, transfers and account opening on the database stand-in.</summary>
+''' <summary>Accounts, ledger, transfers and account opening on the database stand-in.</summary>
 Public Class ClientTests
 
     ''' <summary>Client 2001 with accounts CL2001 (5000), CL2002 (1000) and 2003 (20000), and their postings.</summary>

@@ -1,4 +1,4 @@
-''' <summary>S1, C4 and R22: the services answer from the started database stand-in.</summary>
+''' <summary>The services answer from the started database stand-in.</summary>
 Public Class FoundationTests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>R1–R5 and R19–R21: the customer requests of Request.svc, on the tests' own rows (ids 3000–3999).</summary>
+''' <summary>The customer requests of Request.svc, on the tests' own rows (ids 3000–3999).</summary>
 Public Class RequestTests
 
     Private ReadOnly svc As New Request()
@@ -26,7 +26,7 @@ Public Class RequestTests
     End Function
 
     <Fact>
-    Public Sub R1_cheque_book_request_is_stored_once_while_pending()
+    Public Sub Cheque_book_request_is_stored_once_while_pending()
         Dim id = svc.SaveChequeBookRequest(3001, 1, 3001, 25, "for rent", 2, 3)
         Assert.True(id > 0)
         Dim row = Db.Rows("SELECT r.RequestType, r.RequestStatusId, r.RequestDetails, c.QuantityPerBook, c.NumberOfChequeBook, c.NumberOfLeaves " &
@@ -46,14 +46,14 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R1_cheque_book_by_number_is_refused_for_an_unknown_or_ineligible_account()
+    Public Sub Cheque_book_by_number_is_refused_for_an_unknown_or_ineligible_account()
         Assert.Equal("99 | Account not found.", svc.SavingChequeRequest("3000003999", 1))
         Assert.Equal("99 | Cheque book facility is not available for this account.", svc.SavingChequeRequest("3000003004", 1))
         Assert.Equal(0L, CLng(Db.Scalar("SELECT COUNT(*) FROM hd_Request WHERE AccountId = 3004")))
     End Sub
 
     <Fact>
-    Public Sub R2_stop_payment_requests_store_the_cheque_and_its_range()
+    Public Sub Stop_payment_requests_store_the_cheque_and_its_range()
         Dim id = svc.SaveStopPaymentRequest(3001, 1, 3001, 300105, Day, "Payee RQ", 500D, "lost", 31)
         Assert.True(id > 0)
         Assert.Equal(0, svc.SaveStopPaymentRequest(3001, 1, 3001, 300105, Day, "Payee RQ", 500D, "lost", 31))
@@ -80,7 +80,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R2_stop_at_the_branch_is_refused_for_an_unknown_book_a_stopped_or_a_paid_cheque()
+    Public Sub Stop_at_the_branch_is_refused_for_an_unknown_book_a_stopped_or_a_paid_cheque()
         Db.Exec("INSERT INTO b_Transaction (AccountId, OrgElementId, TransactionDate, ValueDate, Particulars, ChequeNo, Debit) " &
                 "VALUES (3001, 1, '2026-12-03', '2026-12-03', 'cheque', '300102', 750)")
         Dim ex = Assert.ThrowsAny(Of Exception)(Sub() svc.SubmitStopPaymentDetails(3001, 1, 3001, 0, Day, "", 750D, "", 3001))
@@ -94,7 +94,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R3_loan_request_is_saved_read_updated_and_deleted()
+    Public Sub Loan_request_is_saved_read_updated_and_deleted()
         Assert.Contains("811", Texts(svc.GetLoanType_IBL().Tables(0), "AccountHeadId"))
         Assert.Contains("961", Texts(svc.GetLoanType().Tables(0), "AccountHeadId"))
         Assert.Contains("1031", Texts(svc.GetloanScheme().Tables(0), "calculationtypeid"))
@@ -124,7 +124,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R4_and_R5_statement_request_and_the_request_history()
+    Public Sub Statement_request_and_the_request_history()
         Dim loanId = svc.SaveLoanRequest(3001, 1, 961, 1000, 6, Day, 3001)
         Dim id = svc.SaveAccountSatementRequest(3001, 1, 3001, New Date(2026, 11, 30), New Date(2026, 11, 1))
         Assert.True(id > loanId)
@@ -153,7 +153,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R19_fund_transfer_requests_within_and_to_another_bank()
+    Public Sub Fund_transfer_requests_within_and_to_another_bank()
         Assert.Contains("STB", Texts(svc.BindBank_FT(1).Tables(0), "BankListId"))
         Assert.Equal({"STB001", "STB002"}, Texts(svc.BindBranches_FT(1, "STB").Tables(0), "BranchId").OrderBy(Function(s) s).ToArray())
 
@@ -176,7 +176,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R20_swift_request_is_stored_once_and_read_back()
+    Public Sub Swift_request_is_stored_once_and_read_back()
         Assert.Contains("USD", Texts(svc.BindCurrency().Tables(0), "CurrencyCode"))
         Dim save = Function() svc.SaveSwiftRequest(3001, 3001, 1, 0, 0, "2026-12-01", "RQ Remitter 3001", "Street 1", "Ana", "555", "rq3001@example.test",
                                                    1000D, "12.5", 987.5D, 2, "", "BICXXX", "", "Bo", "Far Bank", "DE001", "", "Far Street", "DE", "", "invoice", "True")
@@ -191,7 +191,7 @@ Public Class RequestTests
     End Sub
 
     <Fact>
-    Public Sub R21_deposit_account_request_with_its_lists()
+    Public Sub Deposit_account_request_with_its_lists()
         Assert.Equal({"75", "78", "79"}, Texts(svc.GetDepositeType().Tables(0), "CodeId").OrderBy(Function(s) s).ToArray())
         Assert.DoesNotContain("1", Texts(svc.GetCurrencyType().Tables(0), "CurrencyID"))
         Dim freq = Texts(svc.GetAccStatementFrequency().Tables(0), "CodeId")

@@ -1,4 +1,4 @@
-''' <summary>R11–R18: trade finance of Request.svc (guarantees, letters of credit, amendments, inquiry) on the stand-in.</summary>
+''' <summary>Trade finance of Request.svc (guarantees, letters of credit, amendments, inquiry) on the stand-in.</summary>
 Public Class TradeFinanceTests
 
     Private Const Org As Integer = 1
@@ -63,7 +63,7 @@ Public Class TradeFinanceTests
     End Function
 
     <Fact>
-    Public Sub R11_BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
+    Public Sub BG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
         ClearBG(5011)
         Assert.Contains(CType(svc, IRequest).BindBgType(Org).Tables(0).Rows.Cast(Of DataRow)(), Function(r) CStr(r("BGTypeName")) = "Bid Bond")
         SaveBG(5011, "TFBG11A", 25000D)
@@ -96,7 +96,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R12_SG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
+    Public Sub SG_application_is_saved_submitted_answered_by_the_bank_and_deleted()
         ClearSG(5012)
         SaveSG(5012, "TFBL12A", "Hansa Lines", "V12", "Hansa Shipping", "USD", #2026-03-01#, 40000D)
         SaveSG(5012, "TFBL12B", "Hansa Lines", "V12", "Hansa Shipping", "USD", #2026-03-01#, 100D)
@@ -125,7 +125,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R13_LC_is_submitted_answered_and_summed_into_the_outstanding_amount()
+    Public Sub LC_is_submitted_answered_and_summed_into_the_outstanding_amount()
         ClearLC(5130, 5139)
         ClearBG(5013)
         AddLC(5131, 5013, 10000D, "USD", #2099-12-31#, "Saved")
@@ -152,7 +152,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R14_LC_amendment_is_stored_listed_loaded_updated_and_deleted()
+    Public Sub LC_amendment_is_stored_listed_loaded_updated_and_deleted()
         ClearLC(5140, 5149)
         AddLC(5141, 5014, 10000D, "USD", #2099-12-31#, "Accepted")
         Db.Exec("INSERT INTO LCAmendment (LCApplicationId, NewLCAmount, IsPassed) VALUES (5141, 9000, 1)")
@@ -187,7 +187,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R15_LC_amendment_request_is_stored_once_per_LC_and_date()
+    Public Sub LC_amendment_request_is_stored_once_per_LC_and_date()
         ClearLC(5150, 5159)
         Db.Exec("DELETE a FROM hd_RequestLCAmendment a JOIN hd_Request r ON r.RequestId = a.RequestId WHERE r.AccountId = 5015")
         Db.Exec("DELETE FROM hd_Request WHERE AccountId = 5015")
@@ -211,7 +211,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R16_SG_amendment_is_saved_listed_loaded_and_deleted()
+    Public Sub SG_amendment_is_saved_listed_loaded_and_deleted()
         ClearSG(5016)
         SaveSG(5016, "TFBL16", "Hansa Lines", "V16", "Hansa Shipping", "USD", #2026-03-01#, 40000D)
         Dim sg = SGId(5016, "TFBL16")
@@ -233,7 +233,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R17_BG_amendment_is_saved_listed_loaded_and_deleted_and_needs_an_amount_change()
+    Public Sub BG_amendment_is_saved_listed_loaded_and_deleted_and_needs_an_amount_change()
         ClearBG(5017)
         SaveBG(5017, "TFBG17", 25000D)
         Dim bg = BGId(5017, "TFBG17")
@@ -271,7 +271,7 @@ Public Class TradeFinanceTests
     End Sub
 
     <Fact>
-    Public Sub R18_inquiries_list_the_accounts_applications_with_their_details_and_history()
+    Public Sub Inquiries_list_the_accounts_applications_with_their_details_and_history()
         SetUpInquiry()
         Dim sg = SGId(5018, "TFBL18A")
         Dim bg = BGId(5018, "TFBG18A")

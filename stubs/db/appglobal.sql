@@ -14,14 +14,14 @@ ALTER TABLE hd_Login ADD COLUMN IF NOT EXISTS ModuleId INT NULL;
 
 DELIMITER $$
 
--- G1 AppGlobal.GetSysMessages
+-- AppGlobal.GetSysMessages
 CREATE OR REPLACE PROCEDURE pr_hd_GetSysMessages(OUT error VARCHAR(500))
 BEGIN
   SET error = '';
   SELECT MessageCode, MessageText FROM hd_SysMessage ORDER BY MessageCode;
 END$$
 
--- G2 AppGlobal.GetAccountBasicDetails (branch connection)
+-- AppGlobal.GetAccountBasicDetails (branch connection)
 CREATE OR REPLACE PROCEDURE pr_hd_GetAccountBasicDetails(IN p_accountId INT, OUT error VARCHAR(500))
 BEGIN
   SET error = '';
@@ -32,7 +32,7 @@ BEGIN
   WHERE a.AccountId = p_accountId;
 END$$
 
--- G3 AppGlobal.GetMenus: the child menus of a menu that an account type may use
+-- AppGlobal.GetMenus: the child menus of a menu that an account type may use
 CREATE OR REPLACE PROCEDURE pr_hd_GetMenus(IN p_menuId INT, IN p_accountTypeCode INT, OUT error VARCHAR(500))
 BEGIN
   SET error = '';
@@ -43,7 +43,7 @@ BEGIN
   ORDER BY m.SortOrder, m.MenuId;
 END$$
 
--- G3 AppGlobal.GetMenusByLoginUser: the child menus of a menu that the accounts of a login may use
+-- AppGlobal.GetMenusByLoginUser: the child menus of a menu that the accounts of a login may use
 CREATE OR REPLACE PROCEDURE pr_hd_GetMenusByLoginUser(IN p_menuId INT, IN p_loginId INT, OUT error VARCHAR(500))
 BEGIN
   SET error = '';
@@ -58,14 +58,14 @@ BEGIN
   ORDER BY m.SortOrder, m.MenuId;
 END$$
 
--- G4 AppGlobal.GetModuleName
+-- AppGlobal.GetModuleName
 CREATE OR REPLACE PROCEDURE pr_hd_GetModuleName(IN p_loginId INT, OUT error VARCHAR(500))
 BEGIN
   SET error = '';
   SELECT md.ModuleName FROM hd_Login l JOIN hd_Module md ON md.ModuleId = l.ModuleId WHERE l.LoginId = p_loginId;
 END$$
 
--- G5 AppGlobal.GetClientEmailConfig
+-- AppGlobal.GetClientEmailConfig
 CREATE OR REPLACE PROCEDURE pr_hd_GetClientEmailConfig(OUT error VARCHAR(500))
 BEGIN
   SET error = '';

@@ -168,7 +168,7 @@ CREATE OR REPLACE VIEW TFApplication AS
 
 DELIMITER $$
 
--- R11 bank guarantee ---------------------------------------------------------------------------------------------
+-- bank guarantee ---------------------------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE pr_hd_BGType(OUT error VARCHAR(500))
 BEGIN
@@ -285,7 +285,7 @@ BEGIN
   WHERE b.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
 END$$
 
--- R12 shipping guarantee ------------------------------------------------------------------------------------------
+-- shipping guarantee ------------------------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE pr_hd_saveSGApplication(
   IN SGApplicationId INT, IN p_SGStatus VARCHAR(5), IN AccountId INT, IN ApplicantName VARCHAR(200),
@@ -367,7 +367,7 @@ BEGIN
   WHERE s.Status IN ('Accepted', 'Rejected') ORDER BY h.HistoryDate DESC;
 END$$
 
--- R13 letter of credit -------------------------------------------------------------------------------------------
+-- letter of credit -------------------------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE pr_hd_Load_LcDetails(IN LCId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
@@ -407,7 +407,7 @@ BEGIN
   GROUP BY t.ProductCode, t.CurrencyCode ORDER BY t.ProductCode, t.CurrencyCode;
 END$$
 
--- R14 LC amendment ----------------------------------------------------------------------------------------------
+-- LC amendment ----------------------------------------------------------------------------------------------
 
 -- The form sends dates and amounts as text: a date as dd/mm/yyyy or yyyy-mm-dd, an amount with or without thousands commas.
 CREATE OR REPLACE FUNCTION tf_TextDate(v VARCHAR(30)) RETURNS DATETIME DETERMINISTIC
@@ -484,7 +484,7 @@ BEGIN
   FROM LCApplication WHERE LCApplicationId = id;
 END$$
 
--- R15 LC amendment request (help desk, HO) ------------------------------------------------------------------------
+-- LC amendment request (help desk, HO) ------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE Pr_c_CheckLCAmendmentRequest(IN p_loginId INT, IN p_AccountId INT, IN p_LCApplicationID INT,
   IN p_LCApplicationNo VARCHAR(50), IN p_AmendmentDate DATETIME, OUT error VARCHAR(500))
@@ -510,7 +510,7 @@ BEGIN
   SELECT newId AS RequestId;
 END$$
 
--- R16 SG amendment -----------------------------------------------------------------------------------------------
+-- SG amendment -----------------------------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE pr_hd_saveSGAmendment(IN SGAmendmentId INT, IN SGApplicationId INT, IN OriginalSGAmount DECIMAL(18,2),
   IN NewSGQty INT, IN NewSGAmount DECIMAL(18,2), IN NewGoodsDescription VARCHAR(500), IN AuthorizedBy INT, IN EnteredBy INT,
@@ -550,7 +550,7 @@ BEGIN
   DELETE FROM SGAmendment WHERE SGAmendmentId = p_SGAmendmentId AND SGApplicationId = p_SGApplicationId;
 END$$
 
--- R17 BG amendment -----------------------------------------------------------------------------------------------
+-- BG amendment -----------------------------------------------------------------------------------------------
 
 CREATE OR REPLACE PROCEDURE pr_hd_saveBGAmendment(IN BGAmendmentId INT, IN BGApplicationId VARCHAR(20),
   IN NewApplicantName VARCHAR(200), IN NewApplicantAddress VARCHAR(500), IN NewBeneficiary VARCHAR(200),
@@ -597,7 +597,7 @@ BEGIN
   DELETE FROM BGAmendment WHERE BGAmendmentId = p_BGAmendmentId AND BGApplicationId = p_BGApplicationId;
 END$$
 
--- R18 inquiry: a NULL or '' filter means any; text is matched with LIKE, dates against the range.
+-- inquiry: a NULL or '' filter means any; text is matched with LIKE, dates against the range.
 CREATE OR REPLACE PROCEDURE pr_hd_GetLCInquiry(IN p_AccountId INT, IN p_lcApplicationId INT, IN p_ReferenceNo VARCHAR(50),
   IN p_BeneficiaryName VARCHAR(200), IN p_CurrencyCode VARCHAR(3), IN p_FromShipmentDate DATETIME,
   IN p_ToShipmentDate DATETIME, IN p_IsImport TINYINT(1), OUT error VARCHAR(500))
@@ -678,7 +678,7 @@ BEGIN
   SELECT * FROM BGApplication b WHERE b.BGApplicationId = BGApplicationId;
 END$$
 
--- R18 history of an application (all three products keep it in LCHistory).
+-- history of an application (all three products keep it in LCHistory).
 CREATE OR REPLACE PROCEDURE pr_hd_lc_GetLCHistoryDetails(IN lcApplicationId VARCHAR(20), OUT error VARCHAR(500))
 BEGIN
   SET error = '';
