@@ -2439,28 +2439,24 @@ Public Class Request
     Public Function GetloginHeaderText1(ByVal value As String, ByVal value1 As String) As DataSet Implements IRequest.GetloginHeaderText1
         Try
             Dim sb As New Text.StringBuilder
-            Dim sb1 As New Text.StringBuilder
-            Dim sb2 As New Text.StringBuilder
             Dim adOptions As New AdDataAccessOptions
-            Dim adOptions1 As New AdDataAccessOptions
-            Dim adOptions2 As New AdDataAccessOptions
             If (value = "0") Then
                 sb.Append("select * from hd_LoginText")
                 adOptions.Query = sb.ToString
                 adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
                 Return AdDataAccessComponent.Select(adOptions)
             ElseIf ((value = "1" AndAlso Not String.IsNullOrEmpty(value1))) Then
-                sb1.Append("select '*'+SPACE (4)+lts.subtext subtext  from hd_LoginText_Subtext lts ")
-                sb1.Append("INNER join dbo.hd_LoginText lt ON lt.LoginTextId=lts.LoginTextId where lt.Heading='" & value1.Replace("'", "''") & "'")
-                adOptions1.Query = sb1.ToString
-                adOptions1.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-                Return AdDataAccessComponent.Select(adOptions1)
+                sb.Append("select '*'+SPACE (4)+lts.subtext subtext  from hd_LoginText_Subtext lts ")
+                sb.Append("INNER join dbo.hd_LoginText lt ON lt.LoginTextId=lts.LoginTextId where lt.Heading='" & value1.Replace("'", "''") & "'")
+                adOptions.Query = sb.ToString
+                adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+                Return AdDataAccessComponent.Select(adOptions)
             ElseIf ((value = "2" AndAlso Not String.IsNullOrEmpty(value1))) Then
-                sb2.Append("select '*'+space(4)+lts.subtext subtext from hd_LoginText_Subtext lts ")
-                sb2.Append("INNER join dbo.hd_LoginText lt ON lt.LoginTextId=lts.LoginTextId where lt.Heading='" & value1.Replace("'", "''") & "'")
-                adOptions2.Query = sb2.ToString
-                adOptions2.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-                Return AdDataAccessComponent.Select(adOptions2)
+                sb.Append("select '*'+space(4)+lts.subtext subtext from hd_LoginText_Subtext lts ")
+                sb.Append("INNER join dbo.hd_LoginText lt ON lt.LoginTextId=lts.LoginTextId where lt.Heading='" & value1.Replace("'", "''") & "'")
+                adOptions.Query = sb.ToString
+                adOptions.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+                Return AdDataAccessComponent.Select(adOptions)
 
             End If
         Catch ex As Exception
@@ -2771,23 +2767,23 @@ Public Class Request
                                      , ByVal PaymentDetails As String, ByVal IsChargesBy As String) As Integer Implements IRequest.SaveSwiftRequest
         Try
             Dim adOptions As New AdDataAccessOptions
-            Dim adOptions1 As New AdDataAccessOptions
+            Dim adOptionsCheck As New AdDataAccessOptions
             Dim paramlist As New Dictionary(Of String, Object)
             Dim dsReq As New DataSet
-            Dim paramlist1 As New Dictionary(Of String, Object)
+            Dim paramListCheck As New Dictionary(Of String, Object)
             Dim retNewReqId As Integer = 0
 
-            adOptions1.StoredProcedureName = "pr_c_checkRequestSwiftTransfer"
-            adOptions1.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
-            paramlist1.Add("@p_SwiftDate", CType(SwiftDate, Date))
-            paramlist1.Add("@p_RemittersName", RemittersName)
-            paramlist1.Add("@p_Email", Email)
-            paramlist1.Add("@p_AmountOfTransfer", AmountOfTransfer)
+            adOptionsCheck.StoredProcedureName = "pr_c_checkRequestSwiftTransfer"
+            adOptionsCheck.ConnectionInfo = New AdConnectionInfo("BankHoConnectionString")
+            paramListCheck.Add("@p_SwiftDate", CType(SwiftDate, Date))
+            paramListCheck.Add("@p_RemittersName", RemittersName)
+            paramListCheck.Add("@p_Email", Email)
+            paramListCheck.Add("@p_AmountOfTransfer", AmountOfTransfer)
 
-            adOptions1.StoredProcedureParamList = paramlist1
-            Dim Result2 As DataSet = AdDataAccessComponent.Execute(adOptions1)
+            adOptionsCheck.StoredProcedureParamList = paramListCheck
+            Dim resultCheck As DataSet = AdDataAccessComponent.Execute(adOptionsCheck)
 
-            If ((Result2.Tables(0).Rows.Count > 0)) Then
+            If ((resultCheck.Tables(0).Rows.Count > 0)) Then
                 retNewReqId = 0
             Else
                 paramlist.Add("@p_LoginId", loginid)
